@@ -61,7 +61,7 @@ Partial Public Class TPictureBox
     ''' Two text slots, each with visibility, font, color, location and alignment. Both colors
     ''' default to white.
     ''' </summary>
-    Dim itext As String
+    Dim itext As String = ""
     Dim itextvisible As Boolean = True
     Dim itextfont As Font
     Dim itextforecolor As Color = Color.White
