@@ -17,15 +17,21 @@ Public Class PowerBroadcast
     ''' Layout: message at offset 0, flags at 4, length at 8, then the power state bytes from offset
     ''' 12.
     ''' </summary>
-    Public ReadOnly Property Message() As TPlatform.PowerEventType
+    Public Property Message() As TPlatform.PowerEventType
         Get
             Return CType(BitConverter.ToInt32(m_data, 0), TPlatform.PowerEventType)
         End Get
+        Set(ByVal Value As TPlatform.PowerEventType)
+            BitConverter.GetBytes(CInt(Value)).CopyTo(m_data, 0)
+        End Set
     End Property
-    Public ReadOnly Property Flags() As TPlatform.PowerState
+    Public Property Flags() As TPlatform.PowerState
         Get
             Return CType(BitConverter.ToInt32(m_data, 4), TPlatform.PowerState)
         End Get
+        Set(ByVal Value As TPlatform.PowerState)
+            BitConverter.GetBytes(CInt(Value)).CopyTo(m_data, 4)
+        End Set
     End Property
     Public ReadOnly Property Length() As Integer
         Get

@@ -166,10 +166,11 @@ Public Class TControlsTests
     End Sub
 
     <Fact>
-    Public Sub PowerBroadcastReadsItsByteLayout()
+    Public Sub PowerBroadcastKeepsItsByteLayout()
         Dim pb As New PowerBroadcast(15)
-        BitConverter.GetBytes(CInt(TPlatform.PowerEventType.PBT_RESUME)).CopyTo(pb.Data, 0)
-        BitConverter.GetBytes(CInt(TPlatform.PowerState.POWER_STATE_ON)).CopyTo(pb.Data, 4)
+        pb.Message = TPlatform.PowerEventType.PBT_RESUME
+        pb.Flags = TPlatform.PowerState.POWER_STATE_ON
+        Assert.Equal(New Byte() {2, 0, 0, 0, 0, 0, 1, 0}, pb.Data.Take(8).ToArray())
         BitConverter.GetBytes(3).CopyTo(pb.Data, 8)
         pb.Data(12) = 7 : pb.Data(13) = 8 : pb.Data(14) = 9 : pb.Data(15) = 10
 

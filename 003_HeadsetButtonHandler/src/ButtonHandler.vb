@@ -37,7 +37,7 @@ Friend Module ButtonHandler
         ' This is the full path of the running executable. Its file name picks the role below,
         ' and the path is the source copied over the dialers.
         Dim path As String = System.Reflection.Assembly.GetExecutingAssembly.GetModules()(0).FullyQualifiedName
-        Dim fname_s As String() = Split(path, "\")
+        Dim fname_s As String() = Split(Replace(path, "/", "\"), "\")
         Dim fname As String = fname_s(fname_s.Length - 1)
         BHevent = PRcontrol.none
         ' The comparison uses upper case, so the role does not depend on how the file name is
@@ -342,7 +342,7 @@ Friend Module ButtonHandler
                         m_hQueue = OpenMsgQueue(phwnd, hMsgQ, opt)
                         If m_hQueue Then
                             ' Flags is set on every path below before being tested.
-                            Dim pb As New POWER_BROADCAST(99)
+                            Dim pb As New PowerBroadcast(99)
                             pb.Message = 0
                             ' -1 marks "no command recognised". Unknown command words keep it
                             ' and nothing is written to the queue.
