@@ -43,7 +43,7 @@ namespace BrivaLix {
             if (this.transparent) {
                 // The snapshot bitmap is exactly the size of bounds, so it maps pixel for pixel
                 // onto the buffer. Bounds of 90x12 give a 90x12 bitmap.
-                bkBitmap = new Bitmap(bounds.Width, bounds.Height, PixelFormat.Format16bppRgb565);
+                bkBitmap = new Bitmap(bounds.Width, bounds.Height, PixelFormat.Format32bppRgb);
                 OnBackgroundChanged();
             }
         }
