@@ -85,6 +85,27 @@ namespace BrivaLix
             Render();
         }
 
+        /// <summary>
+        /// A ControlUpdated handler: copies the sender's area of the buffer to the window, on the
+        /// window's thread once the window exists.
+        /// </summary>
+        protected void ChildUpdated(object sender, EventArgs e)
+        {
+            if (this.Created)
+                this.Invoke(new EventHandler(DrawChild), sender, e);
+            else
+                DrawChild(sender, e);
+        }
+
+        void DrawChild(object sender, EventArgs e)
+        {
+            using (Graphics g = this.CreateGraphics())
+            {
+                Rectangle r = ((ScreenControl)sender).Bounds;
+                g.DrawImage(screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
+            }
+        }
+
         protected override void OnPaintBackground(PaintEventArgs e)
         {
             // The buffer covers the whole screen, so there is no background to paint.

@@ -52,7 +52,7 @@ namespace BrivaLix
             calendar.Font = font_t9r;
             calendar.Color = Color.FromArgb(214, 219, 239);
             calendar.DayFont = font_t7r;
-            calendar.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            calendar.ControlUpdated += new EventHandler(ChildUpdated);
             calendar.DateChanged += new EventHandler(calendar_DateChanged);
             screenControls.Add(calendar);
 
@@ -73,7 +73,7 @@ namespace BrivaLix
             optionsButton.TextOffset = new Point(10, 0);
             optionsButton.Color = Color.FromArgb(214, 219, 239);
             optionsButton.Font = font_t10b;
-            optionsButton.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            optionsButton.ControlUpdated += new EventHandler(ChildUpdated);
             optionsButton.Click += new EventHandler(optionsButton_Click);
             screenControls.Add(optionsButton);
 
@@ -82,7 +82,7 @@ namespace BrivaLix
             exitButton.TextOffset = new Point(-10, 0);
             exitButton.Color = Color.FromArgb(214, 219, 239);
             exitButton.Font = font_t10b;
-            exitButton.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            exitButton.ControlUpdated += new EventHandler(ChildUpdated);
             exitButton.Click += new EventHandler(exitButton_Click);
             screenControls.Add(exitButton);
 
@@ -99,7 +99,7 @@ namespace BrivaLix
             label.Color = color;
             label.HorisontalAlignment = StringAlignment.Center;
             label.VerticalAlignment = StringAlignment.Center;
-            label.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            label.ControlUpdated += new EventHandler(ChildUpdated);
             screenControls.Add(label);
             return label;
         }
@@ -197,21 +197,6 @@ namespace BrivaLix
             Form form = FindForm();
             if (form != null)
                 form.Close();
-        }
-
-        private void child_ControlPartiallyUpdated(object sender, EventArgs e)
-        {
-            if (this.Created) this.Invoke(new EventHandler(UpdateChildView), sender, e);
-            else UpdateChildView(sender, e);
-        }
-
-        private void UpdateChildView(object sender, EventArgs e)
-        {
-            using (Graphics g = this.CreateGraphics())
-            {
-                Rectangle r = ((ScreenControl)sender).Bounds;
-                g.DrawImage(screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
-            }
         }
 
         protected override void RenderBackground()

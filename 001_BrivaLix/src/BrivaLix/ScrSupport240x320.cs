@@ -44,7 +44,7 @@ namespace BrivaLix
             TextLabel title = new TextLabel(this, new Rectangle(15, 10, 180, 24), screenRenderInfo);
             title.Font = font_t10b;
             title.Color = Color.FromArgb(147, 161, 179);
-            title.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            title.ControlUpdated += new EventHandler(ChildUpdated);
             title.HorisontalAlignment = StringAlignment.Near;
             title.VerticalAlignment = StringAlignment.Center;
             title.Text = Program.SupportMenuItemText;
@@ -55,7 +55,7 @@ namespace BrivaLix
             backButton.TextOffset = new Point(10, 0);
             backButton.Color = Color.FromArgb(214, 219, 239);
             backButton.Font = font_t10b;
-            backButton.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            backButton.ControlUpdated += new EventHandler(ChildUpdated);
             backButton.Click += new EventHandler(backButton_Click);
             screenControls.Add(backButton);
 
@@ -63,14 +63,14 @@ namespace BrivaLix
             timeText.HorisontalAlignment = StringAlignment.Near;
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
-            timeText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            timeText.ControlUpdated += new EventHandler(ChildUpdated);
             timeText.Text = DateTime.Now.ToString("t");
             screenControls.Add(timeText);
 
             listBox1 = new ListBox(this, new Rectangle(15, 56, 210, 219), screenRenderInfo);
             listBox1.ItemHeihgt = 220;
             listBox1.Add(new SupportListBoxItem("sli1"));
-            listBox1.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            listBox1.ControlUpdated += new EventHandler(ChildUpdated);
             screenControls.Add(listBox1);
 
             RenderBackground();
@@ -97,25 +97,6 @@ namespace BrivaLix
         {
             if (ParentStack != null)
                 ParentStack.SwitchToScren("Options");
-        }
-
-        /// <summary>
-        /// Copies the sender's area of the buffer to the window, on the window's thread once the
-        /// window exists.
-        /// </summary>
-        private void child_ControlPartiallyUpdated(object sender, EventArgs e)
-        {
-            if (this.Created) this.Invoke(new EventHandler(UpdateChildView), sender, e);
-            else UpdateChildView(sender, e);
-        }
-
-        private void UpdateChildView(object sender, EventArgs e)
-        {
-            using (Graphics g = this.CreateGraphics())
-            {
-                Rectangle r = ((ScreenControl)sender).Bounds;
-                g.DrawImage(screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
-            }
         }
 
         protected override void RenderBackground()
