@@ -56,6 +56,36 @@ namespace BrivaLix.Tests
         }
 
         [Fact]
+        public void GpsTickedOnOptionsDuringRunStartsAndMainUsesIt()
+        {
+            File.WriteAllText(Options.FilePath, "EnableGps=False\n");
+            Environment.SetEnvironmentVariable("GPS_POSITION_FILE", PositionFile("gps.txt", "52.52 13.405"));
+            bool shownOnMain = false, stoppedWhenUnticked = false;
+            System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer();
+            timer.Interval = 300;
+            timer.Tick += delegate
+            {
+                timer.Stop();
+                form = (Form240x320)Program.MainForm;
+                BaseScreen main = Shown;
+                Tap(main, 60, 295);
+                Tap(Shown, 100, 46 + 19);
+                Tap(Shown, 60, 295);
+                shownOnMain = WaitFor(() => Texts(main).Contains("Your location:\n52°31'N 13°24'E"));
+                Tap(main, 60, 295);
+                Tap(Shown, 100, 46 + 19);
+                stoppedWhenUnticked = !Program.GpsLocationProvider.Available;
+                Program.MainForm.Close();
+            };
+            timer.Start();
+            Call("Main");
+            timer.Dispose();
+
+            Assert.True(shownOnMain);
+            Assert.True(stoppedWhenUnticked);
+        }
+
+        [Fact]
         public void LocatorShowsGpsCoordinates()
         {
             Environment.SetEnvironmentVariable("GPS_POSITION_FILE", PositionFile("gps.txt", "52.52 13.405"));

@@ -225,6 +225,7 @@ namespace BrivaLix
 					GpsLocationProvider.Start();
 				if (Options.EnableGsm && Options.GsmDetected)
 					GsmLocationProvider.Start();
+				Options.OptionsChanged += new EventHandler(OptionsChanged);
 
 				MainForm = new Form240x320();
 				Application.Run(MainForm);
@@ -265,9 +266,20 @@ namespace BrivaLix
 			{ }
 		}
 
+		/// <summary>
+		/// Starts or stops each provider as the Options screen changes it, by the rule Main uses at
+		/// start: enabled and detected.
+		/// </summary>
 		private static void OptionsChanged(object sender, EventArgs args)
 		{
-			
+			if (Options.EnableGps && Options.GpsDetected)
+				GpsLocationProvider.Start();
+			else
+				GpsLocationProvider.Stop();
+			if (Options.EnableGsm && Options.GsmDetected)
+				GsmLocationProvider.Start();
+			else
+				GsmLocationProvider.Stop();
 		}
 
 		/// <summary>
