@@ -356,6 +356,23 @@ namespace BrivaLix
             fmt.LineAlignment = StringAlignment.Near;
             fmt.Alignment = StringAlignment.Near;
             fmt.FormatFlags = StringFormatFlags.NoClip;
+            // The shareware text and the payment link follow in the bands OnMouseDown gives.
+            rect = new Rectangle(bounds.X, bounds.Y + 40 + 10 + 12 + 10, bounds.Width, 60);
+            txt = Program.AboutPaiment;
+            renderInfo.ScrGraphics.DrawString(txt, textAboutFont, new SolidBrush(Color.FromArgb(148, 162, 180)), rect, fmt);
+            fmt.LineAlignment = StringAlignment.Center;
+            fmt.Alignment = StringAlignment.Center;
+            fmt.FormatFlags = 0;
+            rect = new Rectangle(bounds.X, bounds.Y + 40 + 10 + 12 + 10 + 60 + 10, bounds.Width, 14);
+            txt = Program.AboutPaimentText;
+            if (uri2Selected)
+            {
+                renderInfo.ScrGraphics.DrawString(txt, uriFont, new SolidBrush(Color.FromArgb(255, 255, 255)), rect, fmt);
+            }
+            else
+            {
+                renderInfo.ScrGraphics.DrawString(txt, uriFont, new SolidBrush(Color.FromArgb(51, 153, 204)), rect, fmt);
+            }
         }
         #endregion
 
