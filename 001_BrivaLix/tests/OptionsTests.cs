@@ -42,7 +42,7 @@ namespace BrivaLix.Tests
             options.SetLocationFromGmtZone(5.6037, -0.187);
             Assert.Equal(4, changes);
             options.Save();
-            File.AppendAllText(Options.FilePath, "LockGsm=True\nLanguage=de\nEnableGsm=perhaps\n");
+            File.AppendAllText(Options.FilePath, "LockGsm=True\nLanguage=de\nEnableGsm=perhaps\nLatitude=1e999\n");
 
             Options loaded = new Options();
             Assert.True(loaded.TropicalZodiac);

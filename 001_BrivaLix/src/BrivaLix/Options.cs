@@ -117,7 +117,7 @@ namespace BrivaLix
                         case "Longitude": longitude = double.Parse(value, CultureInfo.InvariantCulture); break;
                     }
                 }
-                catch (FormatException)
+                catch (Exception e) when (e is FormatException || e is OverflowException)
                 {
                     SystemLog.Warning("Settings: unreadable line " + line);
                 }
