@@ -83,4 +83,12 @@ Partial Public Class MaskedBox
         End If
         ShowMask()
     End Sub
+
+    ''' <summary>
+    ''' Delete never reaches OnKeyPress, so while a mask is set it is ignored here.
+    ''' </summary>
+    Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
+        If tmpMask IsNot Nothing AndAlso e.KeyCode = Keys.Delete Then e.Handled = True
+        MyBase.OnKeyDown(e)
+    End Sub
 End Class

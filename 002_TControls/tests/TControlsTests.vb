@@ -136,6 +136,12 @@ Public Class TControlsTests
                 OnKeyPress(New KeyPressEventArgs(c))
             Next
         End Sub
+
+        ''' <summary>A key as the window gets it, such as Delete, which sends no key press.</summary>
+        Public Sub Press(ByVal key As Keys)
+            Dim m As Message = Message.Create(Handle, &H100, New IntPtr(key), IntPtr.Zero)
+            WndProc(m)
+        End Sub
     End Class
 
     <Fact>
@@ -149,6 +155,10 @@ Public Class TControlsTests
         box.Type("1x23")
         Assert.Equal("12.3_.____", box.Text)
         Assert.Equal(4, box.SelectionStart)
+
+        box.SelectionStart = 0
+        box.Press(Keys.Delete)
+        Assert.Equal("12.3_.____", box.Text)
 
         box.Type(ControlChars.Back & ControlChars.Back)
         Assert.Equal("1_.__.____", box.Text)
