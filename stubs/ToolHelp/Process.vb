@@ -37,7 +37,7 @@ Public Class Process
             If args(0) = "" Then Continue For ' a kernel thread
             Dim program As String = args(0)
             For Each arg As String In args
-                If arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) Then
+                If arg.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso System.IO.Path.GetFileName(args(0)).StartsWith("mono") Then
                     program = arg
                     Exit For
                 End If
