@@ -604,14 +604,15 @@ Public Class TPlatform
         ''' <summary>
         ''' dwSize is taken from Marshal.SizeOf(Me), so it follows the field list: 5 x 4 = 20 bytes.
         ''' The queue holds up to 20 messages of at most 100 bytes each, so reader buffers should be
-        ''' at least 100 bytes.
+        ''' at least 100 bytes. bReadAccess 1 makes the handle a reader's, as a notification queue
+        ''' needs.
         ''' </summary>
         Public Sub Initialize()
             dwSize = Marshal.SizeOf(Me)
             dwFlags = 0
             dwMaxMessages = 20
             cbMaxMessage = 100
-            bReadAccess = 0
+            bReadAccess = 1
         End Sub
     End Structure
 #End Region
@@ -704,12 +705,11 @@ Public Class TPlatform
     ) As [Boolean]
 
     ''' <summary>
-    ''' dwLen is passed by reference and should be set to Marshal.SizeOf of SYSTEM_POWER_STATUS_EX2
-    ''' (56) before the call.
+    ''' dwLen is passed by value and should be Marshal.SizeOf of SYSTEM_POWER_STATUS_EX2 (56).
     ''' </summary>
     Public Declare Function GetSystemPowerStatusEx2 Lib "coredll.dll" ( _
             <Out()> ByRef pStatus As SYSTEM_POWER_STATUS_EX2, _
-            ByRef dwLen As Int32, ByVal fUpdate As [Boolean] _
+            ByVal dwLen As Int32, ByVal fUpdate As [Boolean] _
     ) As [Boolean]
 
 #End Region
