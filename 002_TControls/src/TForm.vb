@@ -31,10 +31,12 @@ Public Class TForm
         gGx = Graphics.FromImage(gBuf)
     End Sub
     ''' <summary>
-    ''' Replaces the buffer with a new blank one at the current screen size. Children must render
-    ''' again to refill it.
+    ''' Replaces the buffer with a new blank one at the current screen size, releasing the old one.
+    ''' Children must render again to refill it.
     ''' </summary>
     Public Sub ReInit()
+        gGx.Dispose()
+        gBuf.Dispose()
         gBuf = New Bitmap(Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height)
         gGx = Graphics.FromImage(gBuf)
     End Sub

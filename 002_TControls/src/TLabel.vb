@@ -104,7 +104,11 @@ Public Class TLabel
                 b = False
             End If
         End If
-        If b Then gr.FillRectangle(New SolidBrush(BackColor), CInt(Left), Top, Width, Height)
+        If b Then
+            Using br As New SolidBrush(BackColor)
+                gr.FillRectangle(br, CInt(Left), Top, Width, Height)
+            End Using
+        End If
         Dim p As Point
         Dim s As Size
         ' A hidden label still paints its background into the buffer; only the text is skipped.
@@ -113,7 +117,9 @@ Public Class TLabel
             s = New System.Drawing.Size(CInt(f.Width()), CInt(f.Height()))
             ' The offset is relative to the label's top-left corner in the buffer.
             p = GetLocationFromContentAlignment(txtalign, s)
-            gr.DrawString(Text, Font, New SolidBrush(ForeColor), Me.Bounds.Left + p.X, Me.Bounds.Top + p.Y)
+            Using br As New SolidBrush(ForeColor)
+                gr.DrawString(Text, Font, br, Me.Bounds.Left + p.X, Me.Bounds.Top + p.Y)
+            End Using
         End If
     End Sub
     ''' <summary>

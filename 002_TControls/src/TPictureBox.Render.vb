@@ -31,7 +31,9 @@ Partial Public Class TPictureBox
         If bg Is Nothing = False AndAlso bg.Image Is Nothing = False Then
             gr.DrawImage(bg.Image, area, Me.Bounds, GraphicsUnit.Pixel)
         Else
-            gr.FillRectangle(New SolidBrush(BackColor), area)
+            Using br As New SolidBrush(BackColor)
+                gr.FillRectangle(br, area)
+            End Using
         End If
         iimgsize = RenderIImage(gr, area, iimg, iimgloc, iimgalign, iimgscale, iimground)
         RenderIImage(gr, area, iimg2, iimg2loc, iimg2align, iimg2scale, iimg2round)
@@ -67,7 +69,9 @@ Partial Public Class TPictureBox
         If fnt Is Nothing Then fnt = Me.Font
         Dim f As SizeF = gr.MeasureString(txt, fnt)
         Dim p As Point = AlignedLocation(area, New Size(CInt(f.Width), CInt(f.Height)), loc, align)
-        gr.DrawString(txt, fnt, New SolidBrush(clr), p.X, p.Y)
+        Using br As New SolidBrush(clr)
+            gr.DrawString(txt, fnt, br, p.X, p.Y)
+        End Using
     End Sub
 
     ''' <summary>
