@@ -405,6 +405,7 @@ Friend Module ButtonHandler
                                 ' succeeded to identify flag
                                 result = WriteMsgQueue(m_hQueue, pb.Data, pb.Data.Length, 0, pb.Flags)
                             End If
+                            TPlatform.CloseHandle(New IntPtr(m_hQueue))
                         End If
                     End If
                 Else
