@@ -1,5 +1,7 @@
 using System;
+using System.Drawing;
 using System.Linq;
+using System.Reflection;
 using BrivaLix.AstroPlanetsLib;
 using Xunit;
 
@@ -45,6 +47,31 @@ namespace BrivaLix.Tests
                 "Moonset: " + mi.Moonset.TimeStamp.ToString(Program.TimeFormat),
                 "Your location:\n51°30'N 0°7'W" }, Texts(main));
             Assert.Equal(new[] { "Options", "Exit" }, Controls(main).OfType<ImageButton>().Select(b => b.Text));
+        }
+
+        [Fact]
+        public void ButtonTextTakesHorizontalAndVerticalAlignmentEachFromItsOwnSetting()
+        {
+            BaseScreen main = OpenMainAt(51.5, -0.13, new DateTime(2024, 1, 1));
+            ImageButton button = Controls(main).OfType<ImageButton>().First();
+            button.HorisontalAlignment = StringAlignment.Near;
+            button.OnRender();
+
+            // The text's pixels, in the button's colour, inside the button's bounds.
+            Bitmap buffer = ((ScreenRenderInfo)typeof(BaseScreen).GetField("screenRenderInfo", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(main)).ScrBuffer;
+            Rectangle b = button.Bounds;
+            int left = b.Right, top = b.Bottom, bottom = b.Top;
+            for (int x = b.Left; x < b.Right; x++)
+                for (int y = b.Top; y < b.Bottom; y++)
+                    if (buffer.GetPixel(x, y).R > 180)
+                    {
+                        left = Math.Min(left, x);
+                        top = Math.Min(top, y);
+                        bottom = Math.Max(bottom, y);
+                    }
+            // Near: at the left edge plus the text offset of 10; Center: the middle row.
+            Assert.InRange(left, b.Left + 10, b.Left + 16);
+            Assert.InRange((top + bottom) / 2, b.Top + b.Height / 2 - 3, b.Top + b.Height / 2 + 3);
         }
 
         [Fact]

@@ -217,14 +217,15 @@ namespace BrivaLix
                 if (!string.IsNullOrEmpty(text))
                 {
                     StringFormat sf = new StringFormat();
-					sf.LineAlignment = horisontalAlignment;
-					sf.Alignment = verticalAlignment;
+					sf.Alignment = horisontalAlignment;
+					sf.LineAlignment = verticalAlignment;
                     // The offset is applied to a copy, so the stored bounds stay as they are. For
                     // example, bounds (10,20,100,40) with TextOffset (2,-3) lay the text out in
                     // (12,17,100,40).
                     Rectangle bnds = bounds;
                     bnds.Offset(textOffset);
                     DarwText(text, font, color, false, bnds, sf);
+                    sf.Dispose();
                 }
                 base.OnRender();
             }

@@ -23,6 +23,7 @@ namespace BrivaLix
                 sf.Alignment = horisontalAlignment;
                 sf.LineAlignment = verticalAlignment;
                 DarwText(text, font, color, true, bounds, sf);
+                sf.Dispose();
                 base.OnRender();
             }
         }
