@@ -30,6 +30,32 @@ namespace BrivaLix.Tests
         }
 
         [Fact]
+        public void TapBelowTheLastRowLeavesTheRowTappedBeforeAlone()
+        {
+            LoadProgram();
+            OpenWindow();
+            Tap(Shown, 60, 295);
+            BaseScreen options = Shown;
+            // Rows of 20 px leave the list's lower part empty.
+            Controls(options).OfType<ListBox>().Single().ItemHeihgt = 20;
+
+            Tap(options, 100, 46 + 2 * 20 + 10);
+            Assert.True(Program.Options.TropicalZodiac);
+            Tap(options, 100, 250);
+            Assert.True(Program.Options.TropicalZodiac);
+        }
+
+        [Fact]
+        public void ClosedWindowsOptionsScreenNoLongerFollowsTheOptions()
+        {
+            LoadProgram();
+            OpenWindow();
+            form.Dispose();
+            form = null;
+            Program.Options.EnableGps = !Program.Options.EnableGps;
+        }
+
+        [Fact]
         public void SettingsAreSavedAndLoadedWithFileOnlyValues()
         {
             Options options = new Options();

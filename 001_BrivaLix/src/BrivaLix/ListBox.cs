@@ -63,7 +63,7 @@ namespace BrivaLix
         /// <summary>
         ///     Drag mode
         /// </summary>
-        private bool dragging = true;
+        private bool dragging = false;
         /// <summary>
         ///     Scroll velocity
         /// </summary>
@@ -126,9 +126,9 @@ namespace BrivaLix
                 if (showVScrollBar != value)
                 {
                     showVScrollBar = value;
-                    // The client area is rebuilt from Bounds minus the bar width on every change.
-                    // This replaces any value set earlier through ClientRect.
-                    clientRect = new Rectangle(Bounds.X, Bounds.Y, Bounds.Width - vScrollBarWidth, Bounds.Height);
+                    // The client area is rebuilt from Bounds, less the bar width while the bar is
+                    // shown, on every change. This replaces any value set earlier through ClientRect.
+                    clientRect = new Rectangle(Bounds.X, Bounds.Y, Bounds.Width - (showVScrollBar ? vScrollBarWidth : 0), Bounds.Height);
                     OnRender();
                 }
             }
@@ -240,9 +240,12 @@ namespace BrivaLix
         /// </summary>
         public void Cear()
         {
-            // Only the items are removed and the list redrawn. The scroll offset and the selected
-            // item keep their values.
+            // The items are removed, with the list's handlers and the selection, and the list
+            // redrawn. The scroll offset keeps its value.
+            foreach (ListBoxItem item in items)
+                item.ControlUpdated -= new EventHandler(item_ControlUpdated);
             items.Clear();
+            selectedItem = null;
             OnRender();
         }
 
@@ -321,12 +324,12 @@ namespace BrivaLix
                             // The clip keeps an item from drawing outside its visible slice. The
                             // item still receives the full row rectangle, so its layout does not
                             // shift as it scrolls out.
-                            renderInfo.ScrGraphics.Clip = new Region(intRect);
+                            renderInfo.ScrGraphics.SetClip(intRect);
                             items[i].OnRender(rect, renderInfo);
                             // The delimiter is clipped to the whole client area and centred under
                             // the row's bottom edge. It is left out for a row whose bottom is
                             // within one pixel of the list bottom.
-                            renderInfo.ScrGraphics.Clip = new Region(ClientRect);
+                            renderInfo.ScrGraphics.SetClip(ClientRect);
                             // Render image delimiter
                             if (delimiterImage != null)
                             {
@@ -346,7 +349,7 @@ namespace BrivaLix
                     }
                     rect.Offset(0, itemHeihgt);
                 }
-                renderInfo.ScrGraphics.Clip = new Region(Bounds);
+                renderInfo.ScrGraphics.SetClip(Bounds);
                 // Render vertical scrollbar
                 if (showVScrollBar)
                 {
@@ -370,9 +373,10 @@ namespace BrivaLix
                             }
                             // The position follows the scroll fraction -offset/(content - height).
                             // At offset -350 with 1000 px of content and a height of 300 the
-                            // fraction is 0.5, so top is Bounds.Y + 105.
+                            // fraction is 0.5, so top is Bounds.Y + 105. Content no taller than
+                            // the list divides by 1 instead, with the bar filling the height.
                             top = Bounds.Y + (int)((Bounds.Height - width) *
-                                ((double)-offset.Y / (double)(items.Count * itemHeihgt - Bounds.Height)));
+                                ((double)-offset.Y / (double)Math.Max(1, items.Count * itemHeihgt - Bounds.Height)));
                             if (top < 0)
                             {
                                 top = 0;
@@ -390,11 +394,12 @@ namespace BrivaLix
                     // top - Bounds.Y + width (195 px in the example above). It leaves 2 px of the
                     // bar width as a gap.
                     Rectangle vscrollRect = new Rectangle(Bounds.Right-vScrollBarWidth+2, Bounds.Y, vScrollBarWidth- 2, top - Bounds.Y + width);
-                    renderInfo.ScrGraphics.FillRectangle(new SolidBrush(Color.FromArgb(42, 66, 96)), vscrollRect);
+                    using (SolidBrush brush = new SolidBrush(Color.FromArgb(42, 66, 96)))
+                        renderInfo.ScrGraphics.FillRectangle(brush, vscrollRect);
                 }
                 // The clip is widened to the parent screen so later drawing is not confined to
                 // this list.
-                renderInfo.ScrGraphics.Clip = new Region(parent.Bounds);
+                renderInfo.ScrGraphics.SetClip(parent.Bounds);
                 base.OnRender();
             }
         }
@@ -439,6 +444,11 @@ namespace BrivaLix
                 if (selectedItem != null) selectedItem.Selected = false;
                 selectedItem = item;
                 item.OnMouseDown(e);
+            }
+            else
+            {
+                // A press on no row leaves no row to release.
+                selectedItem = null;
             }
             base.OnMouseDown(e);
         }
@@ -485,8 +495,9 @@ namespace BrivaLix
                     }
                 }
             }
-            // Without momentum the offset is clamped at the moment of release.
-            if (!enableKineticScroll)
+            // Unless a glide has started, whose Stopped handler aligns the list, the offset is
+            // clamped at the moment of release.
+            if (!scrollAnimation.IsStarted)
             {
                 CheckListAlignment();
             }

@@ -51,8 +51,16 @@ namespace BrivaLix
         protected override void Dispose(bool disposing)
         {
             // The clock timer is stopped first so no tick updates labels after the screen is
-            // disposed.
+            // disposed. The screen then leaves the options' event, which outlives it, and releases
+            // its timer and fonts.
             this.timer1.Enabled = false;
+            if (disposing)
+            {
+                Program.Options.OptionsChanged -= new EventHandler(Options_OptionsChanged);
+                this.timer1.Dispose();
+                foreach (Font font in new Font[] { font_t10r, font_t10b, font_t9r, font_t9b, font_t8r, font_t8b, font_t7r, font_t7b, font_t6r, font_t6b })
+                    font.Dispose();
+            }
             base.Dispose(disposing);
         }
         /// <summary>
@@ -96,7 +104,7 @@ namespace BrivaLix
             this.timeText.Color = Color.FromArgb(76, 115, 153);
 
             this.timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
-            this.timeText.Text = DateTime.Now.ToString("t");
+            this.timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
 
             this.screenControls.Add(this.timeText);
 
@@ -385,7 +393,7 @@ namespace BrivaLix
             try
             {
                 // Failures are logged rather than thrown so the timer keeps ticking.
-                timeText.Text = (DateTime.Now).ToString("t");
+                timeText.Text = (DateTime.Now).ToString(Program.TimeFormat);
 
                 gpsCheckBox.Text2 = "GPS status: Unknown";
             }
