@@ -86,17 +86,24 @@ namespace BrivaLix.Tests
         }
 
         [Fact]
-        public void LocatorShowsGpsCoordinates()
+        public void LocatorShowsGpsCoordinatesAndTheCellInUse()
         {
             Environment.SetEnvironmentVariable("GPS_POSITION_FILE", PositionFile("gps.txt", "52.52 13.405"));
+            Environment.SetEnvironmentVariable("CELL_POSITION_FILE", PositionFile("cell.txt", "48.8566 2.3522"));
+            File.WriteAllText(Options.FilePath, "EnableGsm=True\n");
             LoadProgram();
+            Program.Options.GsmDetected = Program.GsmLocationProvider.Detected;
             Program.GpsLocationProvider.Start();
+            Program.GsmLocationProvider.Start();
             OpenWindow();
             Tap(Shown, 60, 295);
             Tap(Shown, 100, 46 + 5 * 38 + 19);
             BaseScreen locator = Shown;
             Assert.IsType<ScrPosMon240x320>(locator);
             Assert.True(WaitFor(() => Texts(locator).Contains("52.52") && Texts(locator).Contains("13.405")));
+            // The clock's ticks keep the cell's status and position.
+            Assert.True(WaitFor(() => Texts(locator).Contains("48.8566") && Texts(locator).Contains("2.3522")));
+            Assert.Contains(Program.StatusAvailableText, Texts(locator));
         }
     }
 }

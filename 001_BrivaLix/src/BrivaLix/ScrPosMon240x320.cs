@@ -44,10 +44,16 @@ namespace BrivaLix
 
         /// <summary>
         /// The timer is stopped first so that no Tick updates labels while the screen is being torn
-        /// down.
+        /// down. The screen then leaves the options' event and releases its timer and fonts.
         /// </summary>
         protected override void Dispose(bool disposing) {
             timer1.Enabled = false;
+            if (disposing) {
+                Program.Options.OptionsChanged -= new EventHandler(Options_OptionsChanged);
+                timer1.Dispose();
+                foreach (Font font in new Font[] { font_t10r, font_t10b, font_t9r, font_t9b, font_t8r, font_t8b, font_t7r, font_t7b, font_t6r, font_t6b })
+                    font.Dispose();
+            }
             base.Dispose(disposing);
         }
 
@@ -233,7 +239,7 @@ namespace BrivaLix
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
-            timeText.Text = DateTime.Now.ToString("t");
+            timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
             screenControls.Add(timeText);
 
 
@@ -270,17 +276,28 @@ namespace BrivaLix
         {
             try
             {
-                // "t" is the current culture's short time pattern.
-                timeText.Text = DateTime.Now.ToString("t");
+                // The time format chosen in Options: "HH:mm", or "t", the current culture's short
+                // time pattern.
+                timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
 
                 gpsStatusText.Text = Program.GpsStateUnknown;
                 gpsLAText.Text = Program.GpsLocationProvider.CurrentLocation.Latitude.ToString();
                 gpsLOText.Text = Program.GpsLocationProvider.CurrentLocation.Longitude.ToString();
 
                 gsmCellIDText.Text = Program.StatusUnknownText;
-                gsmLAText.Text = "00.000000";
-                gsmLOText.Text = "00.000000";
-                gsmStatusText.Text = Program.StatusDisabledText;
+                // A cell radio in use, by the rule of the setup, shows its status and position.
+                if (Program.Options.GsmDetected && !Program.Options.LockGsm && Program.GsmLocationProvider.Detected)
+                {
+                    gsmLAText.Text = Program.GsmLocationProvider.CurrentLocation.Latitude.ToString();
+                    gsmLOText.Text = Program.GsmLocationProvider.CurrentLocation.Longitude.ToString();
+                    gsmStatusText.Text = Program.GsmLocationProvider.Available ? Program.StatusAvailableText : Program.StatusDetectedText;
+                }
+                else
+                {
+                    gsmLAText.Text = "00.000000";
+                    gsmLOText.Text = "00.000000";
+                    gsmStatusText.Text = Program.StatusDisabledText;
+                }
             }
             catch (Exception exc)
             {
