@@ -42,5 +42,33 @@ namespace BrivaLix.Tests
             Assert.Contains("Info " + Program.ProgramTitle + " stopped.", log);
             Assert.DoesNotContain("Exception", log);
         }
+
+        class CountingAnimation : AnimationBase
+        {
+            public int Runs;
+
+            public CountingAnimation() : base("counting", null)
+            {
+            }
+
+            public override void Run(long tics)
+            {
+                Runs++;
+            }
+        }
+
+        [Fact]
+        public void AnimationEngineRunsAgainWhenStartedAfterStop()
+        {
+            AnimationEngine engine = new AnimationEngine();
+            CountingAnimation animation = new CountingAnimation();
+            engine.AddAnimation(animation);
+            engine.Start();
+            engine.Stop();
+            int runs = animation.Runs;
+            engine.Start();
+            Assert.True(WaitFor(() => animation.Runs > runs));
+            engine.Dispose();
+        }
     }
 }

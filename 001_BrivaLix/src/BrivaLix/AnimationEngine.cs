@@ -84,8 +84,9 @@ namespace BrivaLix
             if (!isStarted)
             {
                 isStarted = true;
-                // Ticks restart at 0 on each Start.
+                // Ticks restart at 0 on each Start, and a Stop's signal is cleared.
                 ticks = 0;
+                terminateEvent.Reset();
                 animationThread = new Thread(new ThreadStart(Run));
                 // A background thread, so it does not keep the process alive.
                 animationThread.IsBackground = true;
@@ -151,8 +152,12 @@ namespace BrivaLix
 
                 if (animationThread != null)
                 {
-                    // Waits up to one second, then aborts the thread.
-                    if (!animationThread.Join(1000))
+                    // Waits up to one second, handling the messages that the thread's Invoke
+                    // waits on, then aborts the thread.
+                    DateTime end = DateTime.Now.AddSeconds(1);
+                    while (!animationThread.Join(10) && DateTime.Now < end)
+                        Application.DoEvents();
+                    if (animationThread.IsAlive)
                     {
                         animationThread.Abort();
                     }
