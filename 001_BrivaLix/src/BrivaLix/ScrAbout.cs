@@ -45,11 +45,18 @@ namespace BrivaLix
         }
 
         /// <summary>
-        /// Stops the clock so Tick no longer writes to timeText once the screen is disposed.
+        /// Stops the clock so Tick no longer writes to timeText once the screen is disposed, and
+        /// releases the timer and the fonts.
         /// </summary>
         protected override void Dispose(bool disposing)
         {
             timer1.Enabled = false;
+            if (disposing)
+            {
+                timer1.Dispose();
+                foreach (Font font in new Font[] { font_t10r, font_t10b, font_t9r, font_t9b, font_t8r, font_t8b, font_t7r, font_t7b, font_t6r, font_t6b })
+                    font.Dispose();
+            }
             base.Dispose(disposing);
         }
 
@@ -81,7 +88,7 @@ namespace BrivaLix
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
-            timeText.Text = DateTime.Now.ToString("t");
+            timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
             screenControls.Add(timeText);
 
             listBox1 = new ListBox(this, new Rectangle(15, 56, 210, 219), screenRenderInfo);
@@ -101,14 +108,15 @@ namespace BrivaLix
         }
 
         /// <summary>
-        /// A Forms timer ticks on the UI thread every 1000 ms. The short time pattern "t" shows
-        /// minutes, so the visible text changes at most once a minute.
+        /// A Forms timer ticks on the UI thread every 1000 ms. The time format chosen in Options,
+        /// "HH:mm" or the short time pattern "t", shows minutes, so the visible text changes at
+        /// most once a minute.
         /// </summary>
         void timer1_Tick(object sender, EventArgs e)
         {
             try
             {
-                timeText.Text = DateTime.Now.ToString("t");
+                timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
             }
             catch (Exception ex)
             {
@@ -287,7 +295,7 @@ namespace BrivaLix
                 }
                 catch { }
             }
-            base.OnMouseDown(e);
+            base.OnMouseUp(e);
         }
 
         /// <summary>
@@ -337,7 +345,8 @@ namespace BrivaLix
             string txt;
             Rectangle rect = new Rectangle(bounds.X, bounds.Y, bounds.Width, 40);
             txt = Program.AboutText;
-            renderInfo.ScrGraphics.DrawString(txt, textAboutFont, new SolidBrush(Color.FromArgb(148, 162, 180)), rect, fmt);
+            using (SolidBrush brush = new SolidBrush(Color.FromArgb(148, 162, 180)))
+                renderInfo.ScrGraphics.DrawString(txt, textAboutFont, brush, rect, fmt);
             fmt.LineAlignment = StringAlignment.Center;
             fmt.Alignment = StringAlignment.Center;
             fmt.FormatFlags = 0;
@@ -346,12 +355,15 @@ namespace BrivaLix
             // The link is drawn white while pressed and blue otherwise.
             if (uriSelected)
             {
-                renderInfo.ScrGraphics.DrawString(txt, uriFont, new SolidBrush(Color.FromArgb(255, 255, 255)), rect, fmt);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(255, 255, 255)))
+                    renderInfo.ScrGraphics.DrawString(txt, uriFont, brush, rect, fmt);
             }
             else
             {
-                renderInfo.ScrGraphics.DrawString(txt, uriFont, new SolidBrush(Color.FromArgb(51, 153, 204)), rect, fmt);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(51, 153, 204)))
+                    renderInfo.ScrGraphics.DrawString(txt, uriFont, brush, rect, fmt);
             }
+            fmt.Dispose();
             fmt = new StringFormat();
             fmt.LineAlignment = StringAlignment.Near;
             fmt.Alignment = StringAlignment.Near;
@@ -359,7 +371,8 @@ namespace BrivaLix
             // The shareware text and the payment link follow in the bands OnMouseDown gives.
             rect = new Rectangle(bounds.X, bounds.Y + 40 + 10 + 12 + 10, bounds.Width, 60);
             txt = Program.AboutPaiment;
-            renderInfo.ScrGraphics.DrawString(txt, textAboutFont, new SolidBrush(Color.FromArgb(148, 162, 180)), rect, fmt);
+            using (SolidBrush brush = new SolidBrush(Color.FromArgb(148, 162, 180)))
+                renderInfo.ScrGraphics.DrawString(txt, textAboutFont, brush, rect, fmt);
             fmt.LineAlignment = StringAlignment.Center;
             fmt.Alignment = StringAlignment.Center;
             fmt.FormatFlags = 0;
@@ -367,12 +380,15 @@ namespace BrivaLix
             txt = Program.AboutPaimentText;
             if (uri2Selected)
             {
-                renderInfo.ScrGraphics.DrawString(txt, uriFont, new SolidBrush(Color.FromArgb(255, 255, 255)), rect, fmt);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(255, 255, 255)))
+                    renderInfo.ScrGraphics.DrawString(txt, uriFont, brush, rect, fmt);
             }
             else
             {
-                renderInfo.ScrGraphics.DrawString(txt, uriFont, new SolidBrush(Color.FromArgb(51, 153, 204)), rect, fmt);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(51, 153, 204)))
+                    renderInfo.ScrGraphics.DrawString(txt, uriFont, brush, rect, fmt);
             }
+            fmt.Dispose();
         }
         #endregion
 

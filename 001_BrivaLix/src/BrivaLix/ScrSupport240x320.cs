@@ -34,6 +34,12 @@ namespace BrivaLix
         protected override void Dispose(bool disposing)
         {
             timer1.Enabled = false;
+            if (disposing)
+            {
+                timer1.Dispose();
+                font_t10b.Dispose();
+                font_t8r.Dispose();
+            }
             base.Dispose(disposing);
         }
 
@@ -64,7 +70,7 @@ namespace BrivaLix
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(ChildUpdated);
-            timeText.Text = DateTime.Now.ToString("t");
+            timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
             screenControls.Add(timeText);
 
             listBox1 = new ListBox(this, new Rectangle(15, 56, 210, 219), screenRenderInfo);
@@ -85,7 +91,7 @@ namespace BrivaLix
         {
             try
             {
-                timeText.Text = DateTime.Now.ToString("t");
+                timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
             }
             catch (Exception ex)
             {

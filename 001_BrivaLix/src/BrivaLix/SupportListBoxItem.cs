@@ -92,7 +92,7 @@ namespace BrivaLix
                 {
                 }
             }
-            base.OnMouseDown(e);
+            base.OnMouseUp(e);
         }
 
         /// <summary>
@@ -141,7 +141,8 @@ namespace BrivaLix
             
             text =  Program.SupportText;
             
-            renderInfo.ScrGraphics.DrawString(text, this.licenseFont, new SolidBrush(Color.FromArgb(148, 162, 180)), rectLicenseTypeText, sLicenseTypeText);
+            using (SolidBrush brush = new SolidBrush(Color.FromArgb(148, 162, 180)))
+                renderInfo.ScrGraphics.DrawString(text, this.licenseFont, brush, rectLicenseTypeText, sLicenseTypeText);
 
 
 
@@ -155,11 +156,13 @@ namespace BrivaLix
             // A pressed link is drawn white, otherwise blue.
             if (this.uriSelected)
             {
-                renderInfo.ScrGraphics.DrawString(text, this.uriFont, new SolidBrush(Color.FromArgb(255, 255, 255)), rectUrlText, sUrlText);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(255, 255, 255)))
+                    renderInfo.ScrGraphics.DrawString(text, this.uriFont, brush, rectUrlText, sUrlText);
             }
             else
             {
-                renderInfo.ScrGraphics.DrawString(text, this.uriFont, new SolidBrush(Color.FromArgb(51, 153, 204)), rectUrlText, sUrlText);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(51, 153, 204)))
+                    renderInfo.ScrGraphics.DrawString(text, this.uriFont, brush, rectUrlText, sUrlText);
             }
 
         	StringFormat sprogramAuthorText = new StringFormat();
@@ -169,7 +172,8 @@ namespace BrivaLix
 
             Rectangle rectProgramAuthorText = new Rectangle(bounds.X, bounds.Y + 50 + 10 + 12 + 10, bounds.Width, 12);
             text = Program.SupportText2;
-            renderInfo.ScrGraphics.DrawString(text, this.supportTextFont, new SolidBrush(Color.FromArgb(148, 162, 180)), rectProgramAuthorText, sprogramAuthorText); 
+            using (SolidBrush brush = new SolidBrush(Color.FromArgb(148, 162, 180)))
+                renderInfo.ScrGraphics.DrawString(text, this.supportTextFont, brush, rectProgramAuthorText, sprogramAuthorText);
 
 
             StringFormat sEMailText = new StringFormat();
@@ -181,12 +185,18 @@ namespace BrivaLix
             text = Program.SupportEMailText;
             if (this.emailSelected)
             {
-                renderInfo.ScrGraphics.DrawString(text, this.eMailFont, new SolidBrush(Color.FromArgb(255, 255, 255)), rectEMailText, sEMailText);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(255, 255, 255)))
+                    renderInfo.ScrGraphics.DrawString(text, this.eMailFont, brush, rectEMailText, sEMailText);
             }
             else
             {
-                renderInfo.ScrGraphics.DrawString(text, this.eMailFont, new SolidBrush(Color.FromArgb(51, 153, 204)), rectEMailText, sEMailText);
+                using (SolidBrush brush = new SolidBrush(Color.FromArgb(51, 153, 204)))
+                    renderInfo.ScrGraphics.DrawString(text, this.eMailFont, brush, rectEMailText, sEMailText);
             }
+            sLicenseTypeText.Dispose();
+            sUrlText.Dispose();
+            sprogramAuthorText.Dispose();
+            sEMailText.Dispose();
         }
     }
 }
