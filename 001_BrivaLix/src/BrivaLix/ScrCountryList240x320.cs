@@ -25,8 +25,14 @@ namespace BrivaLix
         protected override void Dispose(bool disposing)
         {
             // Stop the clock first so no tick writes to timeText while the screen is being
-            // disposed.
+            // disposed, then release the timer and the fonts.
             timer1.Enabled = false;
+            if (disposing)
+            {
+                timer1.Dispose();
+                foreach (Font font in new Font[] { font_t10r, font_t10b, font_t9r, font_t9b, font_t8r, font_t8b, font_t7r, font_t7b, font_t6r, font_t6b })
+                    font.Dispose();
+            }
             base.Dispose(disposing);
         }
 
@@ -58,7 +64,7 @@ namespace BrivaLix
             timeText.Font = this.font_t8r; 
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
-            timeText.Text = DateTime.Now.ToString("t");
+            timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
             this.screenControls.Add(timeText);
 
             listBox1 = new ListBox(this, new Rectangle(16, 46, 208, 224), screenRenderInfo);
@@ -137,9 +143,9 @@ namespace BrivaLix
         {
             try
             {
-                // The "t" pattern gives the short time of the current culture; a failure is logged
-                // so the timer keeps ticking.
-                timeText.Text = System.DateTime.Now.ToString("t");
+                // The time format chosen in Options, "HH:mm" or "t", the short time of the current
+                // culture; a failure is logged so the timer keeps ticking.
+                timeText.Text = System.DateTime.Now.ToString(Program.TimeFormat);
             }
             catch (Exception ex)
             {

@@ -42,6 +42,21 @@ namespace BrivaLix
             Render();
         }
 
+        /// <summary>
+        /// The screen leaves the providers' events and releases its fonts.
+        /// </summary>
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                Program.GpsLocationProvider.LocationChanged -= new EventHandler(provider_LocationChanged);
+                Program.GsmLocationProvider.LocationChanged -= new EventHandler(provider_LocationChanged);
+                foreach (Font font in new Font[] { font_t10b, font_t9r, font_t8r, font_t7r })
+                    font.Dispose();
+            }
+            base.Dispose(disposing);
+        }
+
         private void InitializeComponent()
         {
             RenderBackground();
