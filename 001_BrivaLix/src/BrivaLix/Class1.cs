@@ -49,13 +49,14 @@ namespace BrivaLix
         //-------------------------------------------------
         public override string ToString()
         {
-            int d = Sign * Degrees;
+            // The sign is written apart, so an angle between -1 and 0 keeps it.
+            string d = (Sign < 0 ? "-" : "") + Degrees;
             return String.Format("{0}°{1}'{2}\"", d, Minutes, Seconds);
         }
         //--------------------------------------
         public virtual string ToString(bool shortString)
         {
-            int d = Sign * Degrees;
+            string d = (Sign < 0 ? "-" : "") + Degrees;
             if (shortString)
                 return String.Format("{0}°{1}'", d, Minutes, Seconds);
             else
@@ -246,7 +247,8 @@ namespace BrivaLix
             mi.Age = AG;
             // Percent lit: 0 at new and about 100 at full. A quarter cycle gives cos 90° = 0, so
             // 50.
-            mi.Visible = Convert.ToInt16(0.5 + 50 * (1 - Math.Cos(AG * 360.0 / 29.530588853 * pi / 180.0)));
+            // Rounded half up once: the 0.5 is added and the fraction cut.
+            mi.Visible = Convert.ToInt16(Math.Floor(0.5 + 50 * (1 - Math.Cos(AG * 360.0 / 29.530588853 * pi / 180.0))));
 
             // Bands are 29.53/8 ≈ 3.691 days wide and centred on each phase, so New covers both
             // the first and the last 1.846 days.
@@ -356,7 +358,7 @@ namespace BrivaLix
                 //---------------------------------------
                 if ((lad < 0) || (lam >= 90) ||
                     (lam < 0) || (lam >= 60) ||
-                    (lod < 0) || (lod >= 180) ||
+                    (lod < 0) || (lod > 180) ||
                     (low < 0) || (low >= 60))
                 {
                     // Out-of-range input stops here after waiting for console input, and mi keeps
