@@ -329,10 +329,12 @@ namespace BrivaLix
                         y = (bounds.Height - height1 - height2 - 3) / 2;
 
                         Rectangle textBounds1 = new Rectangle(bounds.X + x, bounds.Y + y, bounds.Width - x - 1, height1);
-                        renderInfo.ScrGraphics.DrawString(text1, this.font1, new SolidBrush(this.color1), textBounds1, sf);
+                        using (SolidBrush brush = new SolidBrush(this.color1))
+                            renderInfo.ScrGraphics.DrawString(text1, this.font1, brush, textBounds1, sf);
 
                         textBounds1 = new Rectangle(bounds.X + x, bounds.Y + y + height1 + 3, bounds.Width - x - 1, height2);
-                        renderInfo.ScrGraphics.DrawString(text2, this.font2, new SolidBrush(this.color2), textBounds1, sf);
+                        using (SolidBrush brush = new SolidBrush(this.color2))
+                            renderInfo.ScrGraphics.DrawString(text2, this.font2, brush, textBounds1, sf);
                     }
                     else
                     {
@@ -341,9 +343,11 @@ namespace BrivaLix
                         y = (bounds.Height - height1) / 2;
 
                         Rectangle textBounds1 = new Rectangle(bounds.X + x, bounds.Y + y, bounds.Width - x - 1, height1);
-                        renderInfo.ScrGraphics.DrawString(text1, this.font1, new SolidBrush(this.color1), textBounds1, sf);
+                        using (SolidBrush brush = new SolidBrush(this.color1))
+                            renderInfo.ScrGraphics.DrawString(text1, this.font1, brush, textBounds1, sf);
                     }
                 }
+                sf.Dispose();
             }
             catch (Exception ex)
             {

@@ -463,6 +463,7 @@ namespace BrivaLix
 			string text = date.ToString(Program.DateFormat) + ", " + date.ToString(Program.YearFormat);
 
 			DarwText(text, font, color, true, r, sf);
+			sf.Dispose();
 			// Draw days of week
 			RenderDays((int)date.DayOfWeek);
 
@@ -511,6 +512,7 @@ namespace BrivaLix
 				// The label is chosen by DayOfWeek value, so it follows the rotated order.
 				DarwText(daysOfWeek[dayOfWeekIndex[i]], dayFont, c, false,
 					new Rectangle(bounds.Left - 1 + i * 21 + hmargin, bounds.Top + 25 + dy, 20 + hmargin, 18), sf);
+				sf.Dispose();
 			}
 		}
 	}

@@ -267,10 +267,12 @@ namespace BrivaLix
                         // for the icon. The icon is drawn afterwards, so it paints over any text
                         // reaching that far.
                         Rectangle textBounds1 = new Rectangle(bounds.X + x, bounds.Y + y, bounds.Width - x - 1, height1);
-                        renderInfo.ScrGraphics.DrawString(text1, this.font1, new SolidBrush(this.color1), textBounds1, sf);
+                        using (SolidBrush brush = new SolidBrush(this.color1))
+                            renderInfo.ScrGraphics.DrawString(text1, this.font1, brush, textBounds1, sf);
 
                         textBounds1 = new Rectangle(bounds.X + x, bounds.Y + y + height1 + 3, bounds.Width - x - 1, height2);
-                        renderInfo.ScrGraphics.DrawString(text2, this.font2, new SolidBrush(this.color2), textBounds1, sf);
+                        using (SolidBrush brush = new SolidBrush(this.color2))
+                            renderInfo.ScrGraphics.DrawString(text2, this.font2, brush, textBounds1, sf);
                     }
                     else
                     {
@@ -279,9 +281,11 @@ namespace BrivaLix
                         y = (bounds.Height - height1) / 2;
 
                         Rectangle textBounds1 = new Rectangle(bounds.X + x, bounds.Y + y, bounds.Width - x - 1, height1);
-                        renderInfo.ScrGraphics.DrawString(text1, this.font1, new SolidBrush(this.color1), textBounds1, sf);
+                        using (SolidBrush brush = new SolidBrush(this.color1))
+                            renderInfo.ScrGraphics.DrawString(text1, this.font1, brush, textBounds1, sf);
                     }
                 }
+                sf.Dispose();
 
                 // The icon appears only while ClickEnabled is true. While selected the pressed
                 // image is used, and if that is null no icon appears at all.

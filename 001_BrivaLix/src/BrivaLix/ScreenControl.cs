@@ -29,6 +29,7 @@ namespace BrivaLix {
 
         public ScreenControl(BaseScreen parent, bool transparent) {
             this.parent = parent;
+            this.transparent = transparent;
         }
         /// <summary>
         /// For a transparent control the pixels under bounds are captured here, so the buffer must
@@ -280,10 +281,14 @@ namespace BrivaLix {
                         EraseBackground();
                     }
 
-                    renderInfo.ScrGraphics.DrawString(str, font, new SolidBrush(clr), r.X, r.Y);
+                    using (SolidBrush brush = new SolidBrush(clr))
+                        renderInfo.ScrGraphics.DrawString(str, font, brush, r.X, r.Y);
                 }
             }
-            catch { }
+            catch (Exception e)
+            {
+                SystemLog.Exception(e);
+            }
 	    }
 
         /// <summary>
@@ -299,10 +304,14 @@ namespace BrivaLix {
                 }
                 if (!string.IsNullOrEmpty(str))
                 {
-                    renderInfo.ScrGraphics.DrawString(str, font, new SolidBrush(clr), r, sf);
+                    using (SolidBrush brush = new SolidBrush(clr))
+                        renderInfo.ScrGraphics.DrawString(str, font, brush, r, sf);
                 }
             }
-            catch { }
+            catch (Exception e)
+            {
+                SystemLog.Exception(e);
+            }
         }
     }
 }

@@ -77,11 +77,12 @@ namespace BrivaLix
             }
             set
             {
-                // Text, Font, alignment and margin setters raise no ControlUpdated, so the list
-                // does not redraw for them. The color, highlight and click setters do.
+                // Font, alignment and margin setters raise no ControlUpdated, so the list does not
+                // redraw for them. The text, color, highlight and click setters do.
                 if (text != value)
                 {
                     text = value;
+                    OnControlUpdated();
                 }
             }
         }
@@ -306,7 +307,9 @@ namespace BrivaLix
             // Selected beats highlighted, which beats the normal color.
             if (highhligted) clr = highlightedTextColor;
             if (selected) clr = selectedTextColor;
-            renderInfo.ScrGraphics.DrawString(text, font, new SolidBrush(clr), rect, sf);
+            using (SolidBrush brush = new SolidBrush(clr))
+                renderInfo.ScrGraphics.DrawString(text, font, brush, rect, sf);
+            sf.Dispose();
         }
     }
 }
