@@ -132,8 +132,9 @@ namespace BrivaLix
             {
                 try
                 {
-                    updateEvent.Set();
+                    // Terminate first, so the thread that the update wakes sees it at once.
                     terminateEvent.Set();
+                    updateEvent.Set();
 
                     if (messageHandlerThread != null)
                     {
@@ -189,15 +190,18 @@ namespace BrivaLix
                             // the delivery loop.
                             try
                             {
-                                if (MessageHandler != null)
+                                // Read once, so a subscriber leaving on another thread cannot
+                                // empty it between the check and the call.
+                                MessageLogEventHandler handler = MessageHandler;
+                                if (handler != null)
                                 {
                                     // invoke handler syncronously 
                                     // via Form.Invoke if syncObject is set
                                     // via delegate if not
                                     if (syncObject != null)
-                                        syncObject.Invoke(MessageHandler, new object[] { messages });
+                                        syncObject.Invoke(handler, new object[] { messages });
                                     else
-                                        MessageHandler(messages);
+                                        handler(messages);
                                 }
                             }
                             catch
