@@ -54,7 +54,7 @@ namespace BrivaLix.Tests
         {
             BaseScreen main = OpenMainAt(51.5, -0.13, new DateTime(2024, 1, 1));
             ImageButton button = Controls(main).OfType<ImageButton>().First();
-            button.HorisontalAlignment = StringAlignment.Near;
+            button.HorizontalAlignment = StringAlignment.Near;
             button.OnRender();
 
             // The text's pixels, in the button's colour, inside the button's bounds.

@@ -37,7 +37,7 @@ namespace BrivaLix.Tests
             Tap(Shown, 60, 295);
             BaseScreen options = Shown;
             // Rows of 20 px leave the list's lower part empty.
-            Controls(options).OfType<ListBox>().Single().ItemHeihgt = 20;
+            Controls(options).OfType<ListBox>().Single().ItemHeight = 20;
 
             Tap(options, 100, 46 + 2 * 20 + 10);
             Assert.True(Program.Options.TropicalZodiac);

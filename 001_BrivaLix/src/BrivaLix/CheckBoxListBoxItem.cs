@@ -198,26 +198,26 @@ namespace BrivaLix
                 }
             }
         }
-        protected StringAlignment horisontalAlignment;
+        protected StringAlignment horizontalAlignment;
         /// <summary>
         /// Unlike the other setters, this does not call OnControlUpdated; the new value is read at
         /// the next OnRender.
         /// </summary>
-        public StringAlignment HorisontalAlignment
+        public StringAlignment HorizontalAlignment
         {
-            get { return horisontalAlignment; }
+            get { return horizontalAlignment; }
             set
             {
-                if (horisontalAlignment != value)
+                if (horizontalAlignment != value)
                 {
-                    horisontalAlignment = value;
+                    horizontalAlignment = value;
                 }
 
             }
         }
         protected StringAlignment verticalAlignment = StringAlignment.Center;
         /// <summary>
-        /// Like HorisontalAlignment, changing this does not call OnControlUpdated.
+        /// Like HorizontalAlignment, changing this does not call OnControlUpdated.
         /// </summary>
         public StringAlignment VerticalAlignment
         {
@@ -272,7 +272,7 @@ namespace BrivaLix
             {
                 StringFormat sf = new StringFormat();
                 sf.LineAlignment = this.verticalAlignment;
-                sf.Alignment = this.horisontalAlignment;
+                sf.Alignment = this.horizontalAlignment;
 
                 int x = 0;
                 int y = 0;

@@ -30,7 +30,7 @@ namespace BrivaLix
             screenStack.AddScreen("PosMon", new ScrPosMon240x320(screenStack));
             screenStack.AddScreen("About", new ScrAbout240x320(screenStack));
             screenStack.AddScreen("Support", new ScrSupport240x320(screenStack));
-            screenStack.SwitchToScren("Main");
+            screenStack.SwitchToScreen("Main");
         }
 
         /// <summary>

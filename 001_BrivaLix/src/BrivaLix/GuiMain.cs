@@ -90,7 +90,7 @@ namespace BrivaLix
 								value = stringNode.Attributes["value"].Value;
 								if (!string.IsNullOrEmpty(key) && !string.IsNullOrEmpty(value))
 								{
-									li.StrinTable.Add(key, value);
+									li.StringTable.Add(key, value);
 								}
 							}
 							catch
@@ -117,8 +117,8 @@ namespace BrivaLix
 		/// </summary>
 		public void GetString(ref string str, LanguageInfo li, string shortcut)
 		{
-			if (li.StrinTable.ContainsKey(shortcut.ToLower()))
-				str = li.StrinTable[shortcut.ToLower()];
+			if (li.StringTable.ContainsKey(shortcut.ToLower()))
+				str = li.StringTable[shortcut.ToLower()];
 		}
 
 		/// <summary>
@@ -285,7 +285,7 @@ namespace BrivaLix
 			if (visible)
 			{
 				// While the control is hidden, nothing is drawn, base included.
-				DarwImage(image, bounds.X, bounds.Y, true);
+				DrawImage(image, bounds.X, bounds.Y, true);
 				base.OnRender();
 			}
 		}
@@ -310,7 +310,7 @@ namespace BrivaLix
 		public Calendar(BaseScreen parent, Rectangle bounds, ScreenRenderInfo screenRenderInfo) :
 			base(parent, bounds, screenRenderInfo, true)
 		{
-			horisontalAlignment = StringAlignment.Center;
+			horizontalAlignment = StringAlignment.Center;
 			verticalAlignment = StringAlignment.Center;
 			// Read only here, so changing FirstDayOfWeek later does not rotate an existing strip.
 			// A value outside 0..6 matches no case and keeps the initializer's order.
@@ -462,7 +462,7 @@ namespace BrivaLix
 			// month and day, then the four-digit year.
 			string text = date.ToString(Program.DateFormat) + ", " + date.ToString(Program.YearFormat);
 
-			DarwText(text, font, color, true, r, sf);
+			DrawText(text, font, color, true, r, sf);
 			sf.Dispose();
 			// Draw days of week
 			RenderDays((int)date.DayOfWeek);
@@ -491,11 +491,11 @@ namespace BrivaLix
 
 				if (dayOfWeekIndex[i] == activeDay)
 				{
-					DarwImage(imageSelected, bounds.Left + i * 21 + hmargin, bounds.Top + 25 + dy, false);
+					DrawImage(imageSelected, bounds.Left + i * 21 + hmargin, bounds.Top + 25 + dy, false);
 				}
 				else
 				{
-					DarwImage(image, bounds.Left + i * 21 + hmargin, bounds.Top + 25 + dy, false);
+					DrawImage(image, bounds.Left + i * 21 + hmargin, bounds.Top + 25 + dy, false);
 				}
 
 				StringFormat sf = new StringFormat();
@@ -510,7 +510,7 @@ namespace BrivaLix
 				}
 				
 				// The label is chosen by DayOfWeek value, so it follows the rotated order.
-				DarwText(daysOfWeek[dayOfWeekIndex[i]], dayFont, c, false,
+				DrawText(daysOfWeek[dayOfWeekIndex[i]], dayFont, c, false,
 					new Rectangle(bounds.Left - 1 + i * 21 + hmargin, bounds.Top + 25 + dy, 20 + hmargin, 18), sf);
 				sf.Dispose();
 			}

@@ -50,7 +50,7 @@ namespace BrivaLix
             this.image = image;
             this.imagePressed = imagePressed;
             this.text = text;
-			horisontalAlignment = StringAlignment.Center;
+			horizontalAlignment = StringAlignment.Center;
 			verticalAlignment = StringAlignment.Center;
         }
 
@@ -64,7 +64,7 @@ namespace BrivaLix
         {
 			// This constructor leaves both images unset. They have to be assigned through Image
 			// and ImagePressed before the button has a picture to draw.
-			horisontalAlignment = StringAlignment.Center;
+			horizontalAlignment = StringAlignment.Center;
 			verticalAlignment = StringAlignment.Center;
         }
 
@@ -82,7 +82,7 @@ namespace BrivaLix
             this.image = image;
             this.imagePressed = imagePressed;
             this.text = text;
-			horisontalAlignment = StringAlignment.Center;
+			horizontalAlignment = StringAlignment.Center;
 			verticalAlignment = StringAlignment.Center;
         }
 
@@ -211,20 +211,20 @@ namespace BrivaLix
             {
                 // The image is drawn first so that the text lands on top of it.
                 if (!pressed)
-                    DarwImage(image,bounds.X,bounds.Y,true);
+                    DrawImage(image,bounds.X,bounds.Y,true);
                 else
-                    DarwImage(imagePressed, bounds.X, bounds.Y, true);
+                    DrawImage(imagePressed, bounds.X, bounds.Y, true);
                 if (!string.IsNullOrEmpty(text))
                 {
                     StringFormat sf = new StringFormat();
-					sf.Alignment = horisontalAlignment;
+					sf.Alignment = horizontalAlignment;
 					sf.LineAlignment = verticalAlignment;
                     // The offset is applied to a copy, so the stored bounds stay as they are. For
                     // example, bounds (10,20,100,40) with TextOffset (2,-3) lay the text out in
                     // (12,17,100,40).
                     Rectangle bnds = bounds;
                     bnds.Offset(textOffset);
-                    DarwText(text, font, color, false, bnds, sf);
+                    DrawText(text, font, color, false, bnds, sf);
                     sf.Dispose();
                 }
                 base.OnRender();

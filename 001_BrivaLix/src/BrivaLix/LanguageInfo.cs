@@ -13,6 +13,6 @@ namespace BrivaLix
         /// <summary>
         /// Created empty, so a new instance starts with a table rather than null.
         /// </summary>
-        public Dictionary<string, string> StrinTable = new Dictionary<string, string>();
+        public Dictionary<string, string> StringTable = new Dictionary<string, string>();
     }
 }

@@ -47,7 +47,7 @@ namespace BrivaLix
         /// <summary>
         ///     Item height in pixels
         /// </summary>
-        protected int itemHeihgt = 50;
+        protected int itemHeight = 50;
         /// <summary>
         ///     Reference to selected item
         /// </summary>
@@ -159,14 +159,14 @@ namespace BrivaLix
             // The lowest allowed offset puts the last row at the bottom. Say 10 rows of 50 px sit
             // in a 300-px area: at -250 the content end is 250 < 300, so offset becomes 300-500 =
             // -200. A list shorter than the area is pinned to the top instead.
-            if ((items.Count * itemHeihgt + offset.Y) < ClientRect.Height)
+            if ((items.Count * itemHeight + offset.Y) < ClientRect.Height)
             {
-                if (items.Count * itemHeihgt < ClientRect.Height)
+                if (items.Count * itemHeight < ClientRect.Height)
                 {
                     offset.Y = 0;
                     return;
                 }
-                offset.Y = ClientRect.Height - items.Count * itemHeihgt;
+                offset.Y = ClientRect.Height - items.Count * itemHeight;
             }
         }
 
@@ -194,11 +194,11 @@ namespace BrivaLix
             // The glide stops early once the first row has moved to within one row height of the
             // bottom. It also stops once less than one row of content is left below the top. The
             // Stopped handler then clamps the offset.
-            if (offset.Y > ClientRect.Height - itemHeihgt)
+            if (offset.Y > ClientRect.Height - itemHeight)
             {
                 sender.Stop();
             }
-            if (items.Count * itemHeihgt + offset.Y < itemHeihgt)
+            if (items.Count * itemHeight + offset.Y < itemHeight)
             {
                 sender.Stop();
             }
@@ -238,7 +238,7 @@ namespace BrivaLix
         /// <summary>
         ///     Clear all items
         /// </summary>
-        public void Cear()
+        public void Clear()
         {
             // The items are removed, with the list's handlers and the selection, and the list
             // redrawn. The scroll offset keeps its value.
@@ -273,19 +273,19 @@ namespace BrivaLix
         /// <summary>
         ///     Gets or sets fixed height of the item
         /// </summary>
-        public int ItemHeihgt
+        public int ItemHeight
         {
             get
             {
-                return itemHeihgt;
+                return itemHeight;
             }
             set
             {
-                if (itemHeihgt != value)
+                if (itemHeight != value)
                 {
                     // A new height takes effect at the next render or alignment; nothing is
                     // redrawn or clamped here.
-                    itemHeihgt = value;
+                    itemHeight = value;
                 }
             }
         }
@@ -296,11 +296,11 @@ namespace BrivaLix
         /// <returns>True when item is visible and false when it is not</returns>
         public bool IsItemVisible(int i)
         {
-            // Row i starts at ClientRect.Y + offset.Y + i * itemHeihgt. With offset -120 and a
+            // Row i starts at ClientRect.Y + offset.Y + i * itemHeight. With offset -120 and a
             // height of 50, row 2 starts 20 px above the top. It is partly cut off but still
             // counts as visible.
-            Rectangle rect = new Rectangle(ClientRect.X, ClientRect.Y + offset.Y, ClientRect.Width, itemHeihgt);
-            rect.Offset(0, itemHeihgt * i);
+            Rectangle rect = new Rectangle(ClientRect.X, ClientRect.Y + offset.Y, ClientRect.Width, itemHeight);
+            rect.Offset(0, itemHeight * i);
             rect.Intersect(ClientRect);
             return !(rect.IsEmpty);
         }
@@ -312,7 +312,7 @@ namespace BrivaLix
                 // Rows wholly outside the client area are skipped. Partly shown rows are clipped
                 // to their visible part.
                 EraseBackground();
-                Rectangle rect = new Rectangle(ClientRect.X, ClientRect.Y + offset.Y, ClientRect.Width, itemHeihgt);
+                Rectangle rect = new Rectangle(ClientRect.X, ClientRect.Y + offset.Y, ClientRect.Width, itemHeight);
                 for (int i = 0; i < items.Count; i++)
                 {
                     try
@@ -336,7 +336,7 @@ namespace BrivaLix
                                 if (rect.Bottom + 1 < ClientRect.Bottom)
                                 {
                                     int x = (ClientRect.Width - 1 - delimiterImage.Size.Width) / 2;
-                                    DarwImage(delimiterImage, rect.X + x, rect.Bottom, false);
+                                    DrawImage(delimiterImage, rect.X + x, rect.Bottom, false);
                                 }
                             }
                         }
@@ -347,7 +347,7 @@ namespace BrivaLix
                         // after it keep their places.
                         SystemLog.Exception(e);
                     }
-                    rect.Offset(0, itemHeihgt);
+                    rect.Offset(0, itemHeight);
                 }
                 renderInfo.ScrGraphics.SetClip(Bounds);
                 // Render vertical scrollbar
@@ -357,12 +357,12 @@ namespace BrivaLix
                     int top = 0;
                     try
                     {
-                        if (items.Count * itemHeihgt > 0)
+                        if (items.Count * itemHeight > 0)
                         {
                             // The bar length scales with the visible share of the content,
                             // Height*Height/content. A 300-px list over 1000 px of rows gives 90
                             // px, capped at the full height when the content is shorter.
-                            width = Bounds.Height * Bounds.Height / (items.Count * itemHeihgt);
+                            width = Bounds.Height * Bounds.Height / (items.Count * itemHeight);
                             if (width < 0)
                             {
                                 width = 0;
@@ -376,7 +376,7 @@ namespace BrivaLix
                             // fraction is 0.5, so top is Bounds.Y + 105. Content no taller than
                             // the list divides by 1 instead, with the bar filling the height.
                             top = Bounds.Y + (int)((Bounds.Height - width) *
-                                ((double)-offset.Y / (double)Math.Max(1, items.Count * itemHeihgt - Bounds.Height)));
+                                ((double)-offset.Y / (double)Math.Max(1, items.Count * itemHeight - Bounds.Height)));
                             if (top < 0)
                             {
                                 top = 0;
@@ -413,7 +413,7 @@ namespace BrivaLix
             // Rows are tested top to bottom and the first hit is returned. A point below the last
             // row or outside the list gives null.
             ListBoxItem retVal = null;
-            Rectangle rect = new Rectangle(ClientRect.X, ClientRect.Y + offset.Y, ClientRect.Width, itemHeihgt);
+            Rectangle rect = new Rectangle(ClientRect.X, ClientRect.Y + offset.Y, ClientRect.Width, itemHeight);
             for (int i = 0; i < items.Count; i++)
             {
                 if (rect.Contains(pos))
@@ -421,7 +421,7 @@ namespace BrivaLix
                     retVal = items[i];
                     break;
                 }
-                rect.Offset(0, itemHeihgt);
+                rect.Offset(0, itemHeight);
             }
             return retVal;
         }
@@ -481,7 +481,7 @@ namespace BrivaLix
                 if (enableKineticScroll)
                 {
                     // A list shorter than its area has nowhere to glide, so it only snaps back.
-                    if ((items.Count * itemHeihgt) < ClientRect.Height)
+                    if ((items.Count * itemHeight) < ClientRect.Height)
                     {
                         CheckListAlignment();
                     }

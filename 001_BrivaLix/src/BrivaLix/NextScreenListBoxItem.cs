@@ -167,25 +167,25 @@ namespace BrivaLix
                 }
             }
         }
-        protected StringAlignment horisontalAlignment;
+        protected StringAlignment horizontalAlignment;
         /// <summary>
         /// Changing this does not call OnControlUpdated; the value is read at the next OnRender.
         /// </summary>
-        public StringAlignment HorisontalAlignment
+        public StringAlignment HorizontalAlignment
         {
-            get { return horisontalAlignment; }
+            get { return horizontalAlignment; }
             set
             {
-                if (horisontalAlignment != value)
+                if (horizontalAlignment != value)
                 {
-                    horisontalAlignment = value;
+                    horizontalAlignment = value;
                 }
 
             }
         }
         protected StringAlignment verticalAlignment = StringAlignment.Center;
         /// <summary>
-        /// Same as HorisontalAlignment: no OnControlUpdated call.
+        /// Same as HorizontalAlignment: no OnControlUpdated call.
         /// </summary>
         public StringAlignment VerticalAlignment
         {
@@ -238,7 +238,7 @@ namespace BrivaLix
             {
                 StringFormat sf = new StringFormat();
                 sf.LineAlignment = this.verticalAlignment;
-                sf.Alignment = this.horisontalAlignment;
+                sf.Alignment = this.horizontalAlignment;
 
                 int x = 0;
                 int y = 0;

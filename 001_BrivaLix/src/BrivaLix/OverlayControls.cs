@@ -270,7 +270,7 @@ namespace BrivaLix
             {
                 // The image goes to the screen graphics, not to the double buffer. The reported
                 // rectangle uses the fixed control size, not the image size.
-                DarwImage(image, position.X, position.Y);
+                DrawImage(image, position.X, position.Y);
                 OnControlUpdated(new Rectangle(position.X, position.Y, size.Width, size.Height));
             }
         }
@@ -294,7 +294,7 @@ namespace BrivaLix
         /// <param name="image">Reference to image</param>
         /// <param name="x">X coordinate</param>
         /// <param name="y">Y coordinate</param>
-        public void DarwImage(ImageClass image, int x, int y)
+        public void DrawImage(ImageClass image, int x, int y)
         {
             if (image != null)
             {

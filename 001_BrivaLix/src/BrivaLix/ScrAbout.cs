@@ -65,11 +65,11 @@ namespace BrivaLix
             RenderBackground();
 
             TextLabel t6 = new TextLabel(this, new Rectangle(15, 10, 180, 24), screenRenderInfo);
-            t6.HorisontalAlignment = StringAlignment.Center;
+            t6.HorizontalAlignment = StringAlignment.Center;
             t6.Font = font_t10b;
             t6.Color = Color.FromArgb(147, 161, 179);
             t6.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            t6.HorisontalAlignment = StringAlignment.Near;
+            t6.HorizontalAlignment = StringAlignment.Near;
             t6.VerticalAlignment = StringAlignment.Center;
             t6.Text = Program.ProgramTitle;
             screenControls.Add(t6);
@@ -84,7 +84,7 @@ namespace BrivaLix
             screenControls.Add(backButton);
 
             timeText = new TextLabel(this, new Rectangle(175, 291, 50, 12), screenRenderInfo);
-            timeText.HorisontalAlignment = StringAlignment.Near;
+            timeText.HorizontalAlignment = StringAlignment.Near;
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
@@ -92,7 +92,7 @@ namespace BrivaLix
             screenControls.Add(timeText);
 
             listBox1 = new ListBox(this, new Rectangle(15, 56, 210, 219), screenRenderInfo);
-            listBox1.ItemHeihgt = 220;
+            listBox1.ItemHeight = 220;
             listBox1.DelimiterImage = null;
             AboutListBoxItem li = new AboutListBoxItem("tbi1");
             listBox1.Add(li);
@@ -127,7 +127,7 @@ namespace BrivaLix
         private void backButton_Click(object sender, EventArgs e)
         {
             if (ParentStack != null)
-                ParentStack.SwitchToScren("Options");
+                ParentStack.SwitchToScreen("Options");
         }
 
         /// <summary>

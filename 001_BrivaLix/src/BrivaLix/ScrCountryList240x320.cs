@@ -41,11 +41,11 @@ namespace BrivaLix
             RenderBackground();
 
             TextLabel lbl1 = new TextLabel(this, new Rectangle(15, 10, 160, 24), screenRenderInfo);            
-            lbl1.HorisontalAlignment = StringAlignment.Center;        
+            lbl1.HorizontalAlignment = StringAlignment.Center;        
             lbl1.Font = this.font_t10b;
             lbl1.Color = Color.FromArgb(147, 161, 179);
             lbl1.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            lbl1.HorisontalAlignment = StringAlignment.Near;
+            lbl1.HorizontalAlignment = StringAlignment.Near;
             lbl1.VerticalAlignment = StringAlignment.Center;
             lbl1.Text = Program.SelectYourLocationText;
             this.screenControls.Add(lbl1);
@@ -60,7 +60,7 @@ namespace BrivaLix
             this.screenControls.Add(backButton);
 
             timeText = new TextLabel(this, new Rectangle(175, 291, 50, 12), screenRenderInfo);
-            timeText.HorisontalAlignment = StringAlignment.Near;
+            timeText.HorizontalAlignment = StringAlignment.Near;
             timeText.Font = this.font_t8r; 
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
@@ -69,7 +69,7 @@ namespace BrivaLix
 
             listBox1 = new ListBox(this, new Rectangle(16, 46, 208, 224), screenRenderInfo);
             listBox1.DelimiterImage = images["hdots.png"];
-            listBox1.ItemHeihgt = 46;
+            listBox1.ItemHeight = 46;
             listBox1.EnableKineticScroll = false;
           
             List<string> countries = Program.CountryLocationProvider.GetCountries(Program.GetGMTOffset());
@@ -78,12 +78,12 @@ namespace BrivaLix
             foreach (string c in countries)
             {
                 tbi1 = new TexttListBoxItem(c);
-                tbi1.HorisontalAlignment = StringAlignment.Near;
+                tbi1.HorizontalAlignment = StringAlignment.Near;
                 tbi1.LeftMargin = 16;
                 tbi1.Text = c;               
                 if (c == Program.Options.Country)
                 {
-                    tbi1.Highhligted = true;
+                    tbi1.Highlighted = true;
                 }
                 tbi1.Color = Color.FromArgb(148, 162, 180);
                 tbi1.SelectedTextColor = Color.FromArgb(255, 255, 255);
@@ -121,7 +121,7 @@ namespace BrivaLix
 
             if (ParentStack != null)
             {
-                ParentStack.SwitchToScren("Options");
+                ParentStack.SwitchToScreen("Options");
             }
 
             // Exactly one item stays highlighted: the one whose text matches the country just
@@ -130,11 +130,11 @@ namespace BrivaLix
             {
                 if (tbi.Text == Program.Options.Country)
                 {
-                    tbi.Highhligted = true;
+                    tbi.Highlighted = true;
                 }
                 else 
                 {
-                    tbi.Highhligted = false;
+                    tbi.Highlighted = false;
                 }
             }
         }
@@ -157,7 +157,7 @@ namespace BrivaLix
         {
             if (ParentStack != null)
             {
-                ParentStack.SwitchToScren("Options");
+                ParentStack.SwitchToScreen("Options");
             }
         }
 

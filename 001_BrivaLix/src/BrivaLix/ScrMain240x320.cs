@@ -112,7 +112,7 @@ namespace BrivaLix
             TextLabel label = new TextLabel(this, bounds, screenRenderInfo);
             label.Font = font;
             label.Color = color;
-            label.HorisontalAlignment = StringAlignment.Center;
+            label.HorizontalAlignment = StringAlignment.Center;
             label.VerticalAlignment = StringAlignment.Center;
             label.ControlUpdated += new EventHandler(ChildUpdated);
             screenControls.Add(label);
@@ -204,7 +204,7 @@ namespace BrivaLix
         private void optionsButton_Click(object sender, EventArgs e)
         {
             if (ParentStack != null)
-                ParentStack.SwitchToScren("Options");
+                ParentStack.SwitchToScreen("Options");
         }
 
         private void exitButton_Click(object sender, EventArgs e)

@@ -72,14 +72,14 @@ namespace BrivaLix
             this.RenderBackground();
 
             TextLabel titleLabel = new TextLabel(this, new Rectangle(15, 10, 160, 24), this.screenRenderInfo);
-            titleLabel.HorisontalAlignment = StringAlignment.Center;
+            titleLabel.HorizontalAlignment = StringAlignment.Center;
             titleLabel.Font = font_t10b;
 
             titleLabel.Color = Color.FromArgb(147, 161, 179);
 
             titleLabel.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
 
-            titleLabel.HorisontalAlignment = StringAlignment.Near;
+            titleLabel.HorizontalAlignment = StringAlignment.Near;
             titleLabel.VerticalAlignment = StringAlignment.Center;
             titleLabel.Text = Program.OptionsScreenText;
 
@@ -98,7 +98,7 @@ namespace BrivaLix
             this.screenControls.Add(backButton);
 
             this.timeText = new TextLabel(this, new Rectangle(175, 291, 50, 12), this.screenRenderInfo);
-            this.timeText.HorisontalAlignment = StringAlignment.Near;
+            this.timeText.HorizontalAlignment = StringAlignment.Near;
             this.timeText.Font = font_t8r;
 
             this.timeText.Color = Color.FromArgb(76, 115, 153);
@@ -113,7 +113,7 @@ namespace BrivaLix
             this.listBox1 = new ListBox(this, new Rectangle(16, 46, 208, 224), this.screenRenderInfo);
 
             listBox1.DelimiterImage = BaseScreen.images["hdots.png"];
-            listBox1.ItemHeihgt = 38;
+            listBox1.ItemHeight = 38;
 
             this.gpsCheckBox = new CheckBoxListBoxItem("cbi1");
 
@@ -185,7 +185,7 @@ namespace BrivaLix
             tropicalZodiacCheckBox.Font1 = font_t8r;
 
 
-            tropicalZodiacCheckBox.Text2 = Program.UseTropicalZodiacDesciption;
+            tropicalZodiacCheckBox.Text2 = Program.UseTropicalZodiacDescription;
             tropicalZodiacCheckBox.Color2 = Color.FromArgb(148, 162, 180);
             tropicalZodiacCheckBox.Font2 = font_t7r;
 
@@ -210,7 +210,7 @@ namespace BrivaLix
             use24hTimeFormatCheckBox.Font1 = font_t8r;
 
 
-            use24hTimeFormatCheckBox.Text2 = Program.Use24hMenuItemDesciption;
+            use24hTimeFormatCheckBox.Text2 = Program.Use24hMenuItemDescription;
             use24hTimeFormatCheckBox.Color2 = Color.FromArgb(148, 162, 180);
             use24hTimeFormatCheckBox.Font2 = font_t7r;
 
@@ -341,7 +341,7 @@ namespace BrivaLix
         {
             if (this.ParentStack != null)
             {
-                this.ParentStack.SwitchToScren("Support");
+                this.ParentStack.SwitchToScreen("Support");
             }
         }
 
@@ -353,7 +353,7 @@ namespace BrivaLix
                 // leaving the screen.
                 gpsCheckBox.CheckBoxchecked = false;
                 gsmCheckBox.CheckBoxchecked = false;
-                this.ParentStack.SwitchToScren("Countries");
+                this.ParentStack.SwitchToScreen("Countries");
             }
         }
 
@@ -361,7 +361,7 @@ namespace BrivaLix
         {
             if (this.ParentStack != null)
             {
-                this.ParentStack.SwitchToScren("About");
+                this.ParentStack.SwitchToScreen("About");
             }
         }
 
@@ -407,7 +407,7 @@ namespace BrivaLix
         {
             if (this.ParentStack != null)
             {
-                this.ParentStack.SwitchToScren("PosMon");
+                this.ParentStack.SwitchToScreen("PosMon");
             }
         }
 
@@ -415,7 +415,7 @@ namespace BrivaLix
         {
             if (this.ParentStack != null)
             {
-                this.ParentStack.SwitchToScren("Main");
+                this.ParentStack.SwitchToScreen("Main");
             }
         }
 

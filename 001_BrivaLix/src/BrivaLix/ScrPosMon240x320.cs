@@ -62,11 +62,11 @@ namespace BrivaLix
             RenderBackground();
 
             TextLabel caption = new TextLabel(this, new Rectangle(15, 10, 160, 24), screenRenderInfo);
-            caption.HorisontalAlignment = StringAlignment.Center;
+            caption.HorizontalAlignment = StringAlignment.Center;
             caption.Font = font_t10b;
             caption.Color = Color.FromArgb(147, 161, 179);
             caption.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            caption.HorisontalAlignment = StringAlignment.Near;
+            caption.HorizontalAlignment = StringAlignment.Near;
             caption.VerticalAlignment = StringAlignment.Center;
 
             caption.Text = Program.LocatorScreenText;
@@ -77,7 +77,7 @@ namespace BrivaLix
             gpsTitle.Font = font_t10r;
             gpsTitle.Color = Color.FromArgb(147, 161, 179);
             gpsTitle.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gpsTitle.HorisontalAlignment = StringAlignment.Center;
+            gpsTitle.HorizontalAlignment = StringAlignment.Center;
             gpsTitle.VerticalAlignment = StringAlignment.Center;
 
             gpsTitle.Text = "GPS";
@@ -88,7 +88,7 @@ namespace BrivaLix
             gsmStatus.Font = font_t8r;
             gsmStatus.Color = Color.FromArgb(147, 161, 179);
             gsmStatus.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmStatus.HorisontalAlignment = StringAlignment.Near;
+            gsmStatus.HorizontalAlignment = StringAlignment.Near;
             gsmStatus.VerticalAlignment = StringAlignment.Center;
 
             gsmStatus.Text = Program.UseGPSPositioningDescription;
@@ -98,7 +98,7 @@ namespace BrivaLix
             gpsStatusText.Font = font_t8r;
             gpsStatusText.Color = Color.FromArgb(147, 161, 179);
             gpsStatusText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gpsStatusText.HorisontalAlignment = StringAlignment.Near;
+            gpsStatusText.HorizontalAlignment = StringAlignment.Near;
             gpsStatusText.VerticalAlignment = StringAlignment.Center;
             gpsStatusText.Text = Program.StatusUnknownText;
             screenControls.Add(gpsStatusText);
@@ -107,7 +107,7 @@ namespace BrivaLix
             gpsL1.Font = font_t8r;
             gpsL1.Color = Color.FromArgb(147, 161, 179);
             gpsL1.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gpsL1.HorisontalAlignment = StringAlignment.Near;
+            gpsL1.HorizontalAlignment = StringAlignment.Near;
             gpsL1.VerticalAlignment = StringAlignment.Center;
             gpsL1.Text = Program.LatitudeText + ":";
             screenControls.Add(gpsL1);
@@ -116,7 +116,7 @@ namespace BrivaLix
             gpsLAText.Font = font_t8r;
             gpsLAText.Color = Color.FromArgb(147, 161, 179);
             gpsLAText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gpsLAText.HorisontalAlignment = StringAlignment.Near;
+            gpsLAText.HorizontalAlignment = StringAlignment.Near;
             gpsLAText.VerticalAlignment = StringAlignment.Center;
             gpsLAText.Text = "00.000000";
             screenControls.Add(gpsLAText);
@@ -125,7 +125,7 @@ namespace BrivaLix
             gpsL2.Font = font_t8r;
             gpsL2.Color = Color.FromArgb(147, 161, 179);
             gpsL2.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gpsL2.HorisontalAlignment = StringAlignment.Near;
+            gpsL2.HorizontalAlignment = StringAlignment.Near;
             gpsL2.VerticalAlignment = StringAlignment.Center;
             gpsL2.Text = Program.LongitudeText + ":";
             screenControls.Add(gpsL2);
@@ -134,7 +134,7 @@ namespace BrivaLix
             gpsLOText.Font = font_t8r;
             gpsLOText.Color = Color.FromArgb(147, 161, 179);
             gpsLOText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gpsLOText.HorisontalAlignment = StringAlignment.Near;
+            gpsLOText.HorizontalAlignment = StringAlignment.Near;
             gpsLOText.VerticalAlignment = StringAlignment.Center;
             gpsLOText.Text = "00.000000";
             screenControls.Add(gpsLOText);
@@ -143,7 +143,7 @@ namespace BrivaLix
             cellTitle.Font = font_t10r;
             cellTitle.Color = Color.FromArgb(147, 161, 179);
             cellTitle.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            cellTitle.HorisontalAlignment = StringAlignment.Center;
+            cellTitle.HorizontalAlignment = StringAlignment.Center;
             cellTitle.VerticalAlignment = StringAlignment.Center;
 
             cellTitle.Text = Program.CellText;
@@ -153,7 +153,7 @@ namespace BrivaLix
             gsmL1.Font = font_t8r;
             gsmL1.Color = Color.FromArgb(147, 161, 179);
             gsmL1.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmL1.HorisontalAlignment = StringAlignment.Near;
+            gsmL1.HorizontalAlignment = StringAlignment.Near;
             gsmL1.VerticalAlignment = StringAlignment.Center;
             gsmL1.Text = Program.StatusText + ":";
             screenControls.Add(gsmL1);
@@ -162,7 +162,7 @@ namespace BrivaLix
             gsmStatusText.Font = font_t8r;
             gsmStatusText.Color = Color.FromArgb(147, 161, 179);
             gsmStatusText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmStatusText.HorisontalAlignment = StringAlignment.Near;
+            gsmStatusText.HorizontalAlignment = StringAlignment.Near;
             gsmStatusText.VerticalAlignment = StringAlignment.Center;
             gsmStatusText.Text = "Not detected";
 
@@ -183,7 +183,7 @@ namespace BrivaLix
             gsmL2.Font = font_t8r;
             gsmL2.Color = Color.FromArgb(147, 161, 179);
             gsmL2.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmL2.HorisontalAlignment = StringAlignment.Near;
+            gsmL2.HorizontalAlignment = StringAlignment.Near;
             gsmL2.VerticalAlignment = StringAlignment.Center;
             gsmL2.Text = Program.CellTowerText + ":";
             screenControls.Add(gsmL2);
@@ -192,7 +192,7 @@ namespace BrivaLix
             gsmCellIDText.Font = font_t8r;
             gsmCellIDText.Color = Color.FromArgb(147, 161, 179);
             gsmCellIDText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmCellIDText.HorisontalAlignment = StringAlignment.Near;
+            gsmCellIDText.HorizontalAlignment = StringAlignment.Near;
             gsmCellIDText.VerticalAlignment = StringAlignment.Center;
             gsmCellIDText.Text = Program.StatusUnknownText;
             screenControls.Add(gsmCellIDText);
@@ -202,7 +202,7 @@ namespace BrivaLix
             gsmL3.Font = font_t8r;
             gsmL3.Color = Color.FromArgb(147, 161, 179);
             gsmL3.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmL3.HorisontalAlignment = StringAlignment.Near;
+            gsmL3.HorizontalAlignment = StringAlignment.Near;
             gsmL3.VerticalAlignment = StringAlignment.Center;
             gsmL3.Text = Program.LatitudeText + ":";
             screenControls.Add(gsmL3);
@@ -211,7 +211,7 @@ namespace BrivaLix
             gsmLAText.Font = font_t8r;
             gsmLAText.Color = Color.FromArgb(147, 161, 179);
             gsmLAText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmLAText.HorisontalAlignment = StringAlignment.Near;
+            gsmLAText.HorizontalAlignment = StringAlignment.Near;
             gsmLAText.VerticalAlignment = StringAlignment.Center;
             gsmLAText.Text = "00.000000";
             screenControls.Add(gsmLAText);
@@ -220,7 +220,7 @@ namespace BrivaLix
             gsmL4.Font = font_t8r;
             gsmL4.Color = Color.FromArgb(147, 161, 179);
             gsmL4.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmL4.HorisontalAlignment = StringAlignment.Near;
+            gsmL4.HorizontalAlignment = StringAlignment.Near;
             gsmL4.VerticalAlignment = StringAlignment.Center;
             gsmL4.Text = Program.LongitudeText + ":";
             screenControls.Add(gsmL4);
@@ -229,13 +229,13 @@ namespace BrivaLix
             gsmLOText.Font = font_t8r;
             gsmLOText.Color = Color.FromArgb(147, 161, 179);
             gsmLOText.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmLOText.HorisontalAlignment = StringAlignment.Near;
+            gsmLOText.HorizontalAlignment = StringAlignment.Near;
             gsmLOText.VerticalAlignment = StringAlignment.Center;
             gsmLOText.Text = "00.000000";
             screenControls.Add(gsmLOText);
 
             timeText = new TextLabel(this, new Rectangle(175, 291, 50, 12), screenRenderInfo);
-            timeText.HorisontalAlignment = System.Drawing.StringAlignment.Near;
+            timeText.HorizontalAlignment = System.Drawing.StringAlignment.Near;
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(child_ControlUpdated);
@@ -311,7 +311,7 @@ namespace BrivaLix
             {
                 // The name must match the one the stack registered. Without a stack the click does
                 // nothing.
-                ParentStack.SwitchToScren("Options");
+                ParentStack.SwitchToScreen("Options");
             }
         }
 

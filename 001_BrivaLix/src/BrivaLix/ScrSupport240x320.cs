@@ -51,7 +51,7 @@ namespace BrivaLix
             title.Font = font_t10b;
             title.Color = Color.FromArgb(147, 161, 179);
             title.ControlUpdated += new EventHandler(ChildUpdated);
-            title.HorisontalAlignment = StringAlignment.Near;
+            title.HorizontalAlignment = StringAlignment.Near;
             title.VerticalAlignment = StringAlignment.Center;
             title.Text = Program.SupportMenuItemText;
             screenControls.Add(title);
@@ -66,7 +66,7 @@ namespace BrivaLix
             screenControls.Add(backButton);
 
             timeText = new TextLabel(this, new Rectangle(175, 291, 50, 12), screenRenderInfo);
-            timeText.HorisontalAlignment = StringAlignment.Near;
+            timeText.HorizontalAlignment = StringAlignment.Near;
             timeText.Font = font_t8r;
             timeText.Color = Color.FromArgb(76, 115, 153);
             timeText.ControlUpdated += new EventHandler(ChildUpdated);
@@ -74,7 +74,7 @@ namespace BrivaLix
             screenControls.Add(timeText);
 
             listBox1 = new ListBox(this, new Rectangle(15, 56, 210, 219), screenRenderInfo);
-            listBox1.ItemHeihgt = 220;
+            listBox1.ItemHeight = 220;
             listBox1.Add(new SupportListBoxItem("sli1"));
             listBox1.ControlUpdated += new EventHandler(ChildUpdated);
             screenControls.Add(listBox1);
@@ -102,7 +102,7 @@ namespace BrivaLix
         private void backButton_Click(object sender, EventArgs e)
         {
             if (ParentStack != null)
-                ParentStack.SwitchToScren("Options");
+                ParentStack.SwitchToScreen("Options");
         }
 
         protected override void RenderBackground()

@@ -21,7 +21,7 @@ namespace BrivaLix {
         protected string text;
         protected Font font;
         protected Color color;
-        protected StringAlignment horisontalAlignment;
+        protected StringAlignment horizontalAlignment;
         protected StringAlignment verticalAlignment;
 
         protected bool transparent;
@@ -131,11 +131,11 @@ namespace BrivaLix {
             }
         }
 
-        public StringAlignment HorisontalAlignment {
-            get { return horisontalAlignment; }
+        public StringAlignment HorizontalAlignment {
+            get { return horizontalAlignment; }
             set {
-                if (horisontalAlignment != value) {
-                    horisontalAlignment = value;
+                if (horizontalAlignment != value) {
+                    horizontalAlignment = value;
                     if (renderOnPropertyChanged) {
                         OnRender();
                     }
@@ -254,7 +254,7 @@ namespace BrivaLix {
         /// <summary>
         /// x and y are buffer coordinates. A null image draws nothing.
         /// </summary>
-        public void DarwImage(ImageClass image, int x, int y, bool updateBackground)
+        public void DrawImage(ImageClass image, int x, int y, bool updateBackground)
         {
             
 	        if( image != null)
@@ -265,7 +265,7 @@ namespace BrivaLix {
 	    /// Null or empty text leaves the buffer untouched, including the background. When
 	    /// updateBackground is set, the whole control area is restored, not only the text area.
 	    /// </summary>
-	    public void DarwText( string str, Font font, Color clr, bool updateBackground, int x, int y)
+	    public void DrawText( string str, Font font, Color clr, bool updateBackground, int x, int y)
 	    {
             try
             {
@@ -295,7 +295,7 @@ namespace BrivaLix {
         /// This overload erases before checking the text, so an empty string with updateBackground
         /// set clears the control.
         /// </summary>
-        public void DarwText(string str, Font font, Color clr, bool updateBackground, Rectangle r, StringFormat sf)
+        public void DrawText(string str, Font font, Color clr, bool updateBackground, Rectangle r, StringFormat sf)
         {
             try{
                 if (updateBackground)

@@ -25,7 +25,7 @@ namespace BrivaLix
         /// <summary>
         /// Hides the shown screen and shows the named one. An unknown name throws.
         /// </summary>
-        public void SwitchToScren(string name)
+        public void SwitchToScreen(string name)
         {
             BaseScreen next = screens[name];
             if (currentScreen != null && currentScreen != next)

@@ -20,9 +20,9 @@ namespace BrivaLix
             if (visible)
             {
                 StringFormat sf = new StringFormat();
-                sf.Alignment = horisontalAlignment;
+                sf.Alignment = horizontalAlignment;
                 sf.LineAlignment = verticalAlignment;
-                DarwText(text, font, color, true, bounds, sf);
+                DrawText(text, font, color, true, bounds, sf);
                 sf.Dispose();
                 base.OnRender();
             }

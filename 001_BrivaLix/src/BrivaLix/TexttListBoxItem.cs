@@ -32,21 +32,21 @@ namespace BrivaLix
         /// </summary>
         protected Color selectedTextColor;
         /// <summary>
-        ///     Color of text at the highligted state
+        ///     Color of text at the highlighted state
         /// </summary>
         private Color highlightedTextColor;
         /// <summary>
-        ///     Text horisontal alignment
+        ///     Text horizontal alignment
         /// </summary>
-        protected StringAlignment horisontalAlignment;
+        protected StringAlignment horizontalAlignment;
         /// <summary>
         ///     Text vertical alignment
         /// </summary>
         protected StringAlignment verticalAlignment = StringAlignment.Center;
         /// <summary>
-        ///     Flag indicats that item is highhligted
+        ///     Flag indicats that item is highlighted
         /// </summary>
-        private bool highhligted = false;
+        private bool highlighted = false;
         /// <summary>
         ///     Flag controls click ability
         /// </summary>
@@ -160,17 +160,17 @@ namespace BrivaLix
         /// <summary>
         ///     Gets or sets highlighted state of the item
         /// </summary>
-        public bool Highhligted
+        public bool Highlighted
         {
             get
             {
-                return highhligted;
+                return highlighted;
             }
             set
             {
-                if (highhligted != value)
+                if (highlighted != value)
                 {
-                    highhligted = value;
+                    highlighted = value;
                     OnControlUpdated();
                 }
             }
@@ -222,19 +222,19 @@ namespace BrivaLix
             }
         }
         /// <summary>
-        ///     Gets or sets horisontal alignment of text
+        ///     Gets or sets horizontal alignment of text
         /// </summary>
-        public StringAlignment HorisontalAlignment
+        public StringAlignment HorizontalAlignment
         {
             get
             {
-                return horisontalAlignment;
+                return horizontalAlignment;
             }
             set
             {
-                if (horisontalAlignment != value)
+                if (horizontalAlignment != value)
                 {
-                    horisontalAlignment = value;
+                    horizontalAlignment = value;
                 }
             }
         }
@@ -300,12 +300,12 @@ namespace BrivaLix
             // Set drawing alignment
             StringFormat sf = new StringFormat();
             sf.LineAlignment = verticalAlignment;
-            sf.Alignment = horisontalAlignment;
+            sf.Alignment = horizontalAlignment;
             // Correct item boundaries
             Rectangle rect = new Rectangle(bounds.X + leftMargin, bounds.Y, bounds.Width - (leftMargin + rightMargin),bounds.Height);
             Color clr = color;
             // Selected beats highlighted, which beats the normal color.
-            if (highhligted) clr = highlightedTextColor;
+            if (highlighted) clr = highlightedTextColor;
             if (selected) clr = selectedTextColor;
             using (SolidBrush brush = new SolidBrush(clr))
                 renderInfo.ScrGraphics.DrawString(text, font, brush, rect, sf);

@@ -91,9 +91,9 @@ namespace BrivaLix
 		public static string UseCellTowerPositioningDescription1;
 		public static string UseCellTowerPositioningDescription2;
 		public static string UseTropicalZodiacMenuItemText;
-		public static string UseTropicalZodiacDesciption;
+		public static string UseTropicalZodiacDescription;
 		public static string Use24hMenuItemText;
-		public static string Use24hMenuItemDesciption;
+		public static string Use24hMenuItemDescription;
 		public static string ManualPositionMenuItemText;
 		
 		public static string ManualPositionDescription;
@@ -380,9 +380,9 @@ namespace BrivaLix
 			UseCellTowerPositioningDescription1 = "Locked in the settings file";
 			UseCellTowerPositioningDescription2 = "Requires internet connection";
 			UseTropicalZodiacMenuItemText = "Use Tropical Zodiac";
-			UseTropicalZodiacDesciption = "Uncheck for sidereal Zodiac";
+			UseTropicalZodiacDescription = "Uncheck for sidereal Zodiac";
 			Use24hMenuItemText = "Use 24h time format";
-			Use24hMenuItemDesciption = "Uncheck for 12 hour";
+			Use24hMenuItemDescription = "Uncheck for 12 hour";
 			ManualPositionMenuItemText = "Set position manually";
 			ManualPositionDescription = "TimeZone";
 			LocatorMenuItemText = "Locator";
