@@ -29,7 +29,7 @@ namespace BrivaLix
             this.Image = img;
 
             if (img == null)
-                LoadFromFile();
+                LoadFromResource();
         }
 
         public void Dispose()
@@ -56,7 +56,7 @@ namespace BrivaLix
         /// Any failure, such as a missing resource or bad image data, leaves Image null. Render
         /// then draws nothing and still returns true.
         /// </summary>
-        private void LoadFromFile()
+        private void LoadFromResource()
         {
             try
             {

@@ -64,15 +64,15 @@ namespace BrivaLix
         {
             RenderBackground();
 
-            TextLabel t6 = new TextLabel(this, new Rectangle(15, 10, 180, 24), screenRenderInfo);
-            t6.HorizontalAlignment = StringAlignment.Center;
-            t6.Font = font_t10b;
-            t6.Color = Color.FromArgb(147, 161, 179);
-            t6.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            t6.HorizontalAlignment = StringAlignment.Near;
-            t6.VerticalAlignment = StringAlignment.Center;
-            t6.Text = Program.ProgramTitle;
-            screenControls.Add(t6);
+            TextLabel titleLabel = new TextLabel(this, new Rectangle(15, 10, 180, 24), screenRenderInfo);
+            titleLabel.HorizontalAlignment = StringAlignment.Center;
+            titleLabel.Font = font_t10b;
+            titleLabel.Color = Color.FromArgb(147, 161, 179);
+            titleLabel.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            titleLabel.HorizontalAlignment = StringAlignment.Near;
+            titleLabel.VerticalAlignment = StringAlignment.Center;
+            titleLabel.Text = Program.ProgramTitle;
+            screenControls.Add(titleLabel);
 
             backButton = new ImageButton(this, 3, 277, images["button_left_down2.png"], images["button_left_down2_press.png"],
                 Program.BackButtonText, screenRenderInfo);

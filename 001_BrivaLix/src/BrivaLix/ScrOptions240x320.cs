@@ -224,25 +224,25 @@ namespace BrivaLix
             listBox1.Add(use24hTimeFormatCheckBox);
 
 
-            NextScreenListBoxItem sitesSelectingItem = new NextScreenListBoxItem("cbi3");
-            sitesSelectingItem.Selected = false;
+            NextScreenListBoxItem manualPositionItem = new NextScreenListBoxItem("cbi3");
+            manualPositionItem.Selected = false;
 
-            sitesSelectingItem.ImageNext = BaseScreen.images["arrow_right.png"];
-            sitesSelectingItem.ImageNextPressed = BaseScreen.images["arrow_right_press.png"];
+            manualPositionItem.ImageNext = BaseScreen.images["arrow_right.png"];
+            manualPositionItem.ImageNextPressed = BaseScreen.images["arrow_right_press.png"];
 
 
-            sitesSelectingItem.Text1 = Program.ManualPositionMenuItemText;
-            sitesSelectingItem.Color1 = Color.FromArgb(255, 255, 255);
-            sitesSelectingItem.Font1 = font_t8r;
+            manualPositionItem.Text1 = Program.ManualPositionMenuItemText;
+            manualPositionItem.Color1 = Color.FromArgb(255, 255, 255);
+            manualPositionItem.Font1 = font_t8r;
 
-            sitesSelectingItem.Text2 = Program.ManualPositionDescription+": "+TimeZone.CurrentTimeZone.StandardName;
-            sitesSelectingItem.Color2 = Color.FromArgb(148, 162, 180);
-            sitesSelectingItem.Font2 = font_t7r;
-            sitesSelectingItem.ClickEnabled = true;
+            manualPositionItem.Text2 = Program.ManualPositionDescription+": "+TimeZone.CurrentTimeZone.StandardName;
+            manualPositionItem.Color2 = Color.FromArgb(148, 162, 180);
+            manualPositionItem.Font2 = font_t7r;
+            manualPositionItem.ClickEnabled = true;
 
-            sitesSelectingItem.Click += new EventHandler(cbi3_Click);
+            manualPositionItem.Click += new EventHandler(manualPositionItem_Click);
 
-            listBox1.Add(sitesSelectingItem);
+            listBox1.Add(manualPositionItem);
 
 
 
@@ -262,7 +262,7 @@ namespace BrivaLix
             locatorItem.Font2 = font_t7r;
             locatorItem.ClickEnabled = true;
 
-            locatorItem.Click += new EventHandler(gpsCheckBox_Click);
+            locatorItem.Click += new EventHandler(locatorItem_Click);
 
             listBox1.Add(locatorItem);
 
@@ -279,7 +279,7 @@ namespace BrivaLix
             supportItem.Font1 = font_t8r;
             supportItem.ClickEnabled = true;
 
-            supportItem.Click += new EventHandler(cbi6_Click);
+            supportItem.Click += new EventHandler(supportItem_Click);
 
             listBox1.Add(supportItem);
 
@@ -298,7 +298,7 @@ namespace BrivaLix
             aboutItem.Font1 = font_t8r;
             aboutItem.ClickEnabled = true;
 
-            aboutItem.Click += new EventHandler(cbi4_Click);
+            aboutItem.Click += new EventHandler(aboutItem_Click);
 
             listBox1.Add(aboutItem);
             
@@ -337,7 +337,7 @@ namespace BrivaLix
         	Program.Options.TropicalZodiac = tropicalZodiacCheckBox.CheckBoxchecked;
         }
         
-        private void cbi6_Click(object sender, EventArgs e)
+        private void supportItem_Click(object sender, EventArgs e)
         {
             if (this.ParentStack != null)
             {
@@ -345,7 +345,7 @@ namespace BrivaLix
             }
         }
 
-        private void cbi3_Click(object sender, EventArgs e)
+        private void manualPositionItem_Click(object sender, EventArgs e)
         {
             if (this.ParentStack != null)
             {
@@ -357,7 +357,7 @@ namespace BrivaLix
             }
         }
 
-        private void cbi4_Click(object sender, EventArgs e)
+        private void aboutItem_Click(object sender, EventArgs e)
         {
             if (this.ParentStack != null)
             {
@@ -403,7 +403,7 @@ namespace BrivaLix
             }
         }
 
-        private void gpsCheckBox_Click(object sender, EventArgs e)
+        private void locatorItem_Click(object sender, EventArgs e)
         {
             if (this.ParentStack != null)
             {

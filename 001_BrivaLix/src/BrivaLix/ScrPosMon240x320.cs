@@ -84,15 +84,15 @@ namespace BrivaLix
 
             screenControls.Add(gpsTitle);
 
-            TextLabel gsmStatus = new TextLabel(this, new Rectangle(15, 80, 60, 12), screenRenderInfo);
-            gsmStatus.Font = font_t8r;
-            gsmStatus.Color = Color.FromArgb(147, 161, 179);
-            gsmStatus.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
-            gsmStatus.HorizontalAlignment = StringAlignment.Near;
-            gsmStatus.VerticalAlignment = StringAlignment.Center;
+            TextLabel gpsStatusLabel = new TextLabel(this, new Rectangle(15, 80, 60, 12), screenRenderInfo);
+            gpsStatusLabel.Font = font_t8r;
+            gpsStatusLabel.Color = Color.FromArgb(147, 161, 179);
+            gpsStatusLabel.ControlUpdated += new EventHandler(child_ControlPartiallyUpdated);
+            gpsStatusLabel.HorizontalAlignment = StringAlignment.Near;
+            gpsStatusLabel.VerticalAlignment = StringAlignment.Center;
 
-            gsmStatus.Text = Program.UseGPSPositioningDescription;
-            screenControls.Add(gsmStatus);
+            gpsStatusLabel.Text = Program.UseGPSPositioningDescription;
+            screenControls.Add(gpsStatusLabel);
 
             gpsStatusText = new TextLabel(this, new Rectangle(80, 80, 90, 12), screenRenderInfo);
             gpsStatusText.Font = font_t8r;
