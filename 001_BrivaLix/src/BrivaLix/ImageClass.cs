@@ -60,13 +60,12 @@ namespace BrivaLix
         {
             try
             {
-                UnmanagedMemoryStream str = (UnmanagedMemoryStream)Assembly.GetExecutingAssembly().GetManifestResourceStream(FullName);
+                Stream str = Assembly.GetExecutingAssembly().GetManifestResourceStream(FullName);
                 // A Bitmap needs its stream for its whole life, so a copy that owns its pixels is
                 // kept and the stream can be closed.
                 using (Bitmap loaded = new Bitmap(str))
                     Image = new Bitmap(loaded);
                 str.Close();
-                str = null;
             }
             catch
             {

@@ -172,7 +172,6 @@ namespace BrivaLix
 
         private void scrollAnimation_Stopped(AnimationBase sender)
         {
-            ListBox list = (ListBox)sender.State;
             // Stopped arrives through Invoke, so the snap-back runs on the interface thread once
             // the glide ends. velocity is zeroed so nothing stale carries into the next start.
             CheckListAlignment();
@@ -376,7 +375,7 @@ namespace BrivaLix
                             // fraction is 0.5, so top is Bounds.Y + 105. Content no taller than
                             // the list divides by 1 instead, with the bar filling the height.
                             top = Bounds.Y + (int)((Bounds.Height - width) *
-                                ((double)-offset.Y / (double)Math.Max(1, items.Count * itemHeight - Bounds.Height)));
+                                ((double)-offset.Y / Math.Max(1, items.Count * itemHeight - Bounds.Height)));
                             if (top < 0)
                             {
                                 top = 0;

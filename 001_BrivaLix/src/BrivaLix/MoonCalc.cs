@@ -215,7 +215,6 @@ namespace BrivaLix
             double year = dt.Year,
             month = dt.Month,
             day = dt.Day;
-            double pi = Math.PI;
             // March-based year: January and February count as months 10 and 11 of the previous
             // year, which puts the leap day at the end.
             double x = year - Math.Floor((12 - month) / 10.0);
@@ -248,7 +247,7 @@ namespace BrivaLix
             // Percent lit: 0 at new and about 100 at full. A quarter cycle gives cos 90° = 0, so
             // 50.
             // Rounded half up once: the 0.5 is added and the fraction cut.
-            mi.Visible = Convert.ToInt16(Math.Floor(0.5 + 50 * (1 - Math.Cos(AG * 360.0 / 29.530588853 * pi / 180.0))));
+            mi.Visible = Convert.ToInt16(Math.Floor(0.5 + 50 * (1 - Math.Cos(AG * 360.0 / 29.530588853 * PI / 180.0))));
 
             // Bands are 29.53/8 ≈ 3.691 days wide and centred on each phase, so New covers both
             // the first and the last 1.846 days.
@@ -489,13 +488,11 @@ namespace BrivaLix
         /// </summary>
         private double interpolate(double f0, double f1, double f2, double p)
         {
-            double a, b, c, result;
+            double a, b;
 
             a = f1 - f0;
             b = f2 - f1 - a;
-            c = f0 + p * (2.0 * a + b * (2.0 * p - 1.0));
-            result = c;
-            return result;
+            return f0 + p * (2.0 * a + b * (2.0 * p - 1.0));
         }
 
         /// <summary>
@@ -510,18 +507,18 @@ namespace BrivaLix
             bool ig;
             y = dt.Year;
             im = dt.Month;
-            ig = y >= 1583 ? true : false;
+            ig = y >= 1583;
             if (im == 1 || im == 2)
             {
                 y = y - 1;
                 im = im + 12;
             }
-            s1 = Math.Floor((double)y / 100.0);
+            s1 = Math.Floor(y / 100.0);
             if (ig)
                 s2 = 2 - s1 + Math.Floor(s1 / 4.0);
             else
                 s2 = 0.0;
-            jdate = Math.Floor(365.25 * (y + 4716)) + Math.Floor(30.6001 * (im + 1)) + (double)dt.Day +
+            jdate = Math.Floor(365.25 * (y + 4716)) + Math.Floor(30.6001 * (im + 1)) + dt.Day +
                 s2 - 1524.5;
             return jdate;
         }
@@ -688,7 +685,7 @@ namespace BrivaLix
         private void rise_set(DateTime dt, double lat, double lon, double timeZoneGMT)
         {
             int i, j, k;
-            double zone, t0, jd, ff, rada, tt;
+            double zone, t0, jd, ff, rada;
             double[][] RADecDist = new double[3][];
 
             for (i = 0; i < 3; i++)
@@ -738,7 +735,7 @@ namespace BrivaLix
                 rada = (k + 1.0) / 24.0;
                 RAn[2] = interpolate(RADecDist[0][0], RADecDist[1][0], RADecDist[2][0], rada);
                 Dec[2] = interpolate(RADecDist[0][1], RADecDist[1][1], RADecDist[2][1], rada);
-                tt = test_moon(k, zone, t0, lat, RADecDist[1][2]);
+                test_moon(k, zone, t0, lat, RADecDist[1][2]);
                 //--------------------
                 RAn[0] = RAn[2];
                 Dec[0] = Dec[2];

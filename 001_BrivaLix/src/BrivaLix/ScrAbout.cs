@@ -164,16 +164,11 @@ namespace BrivaLix
         /// </summary>
         private void UpdateChildView(object sender, EventArgs e)
         {
-            Stopwatch sw = new Stopwatch();
-            sw.Start();
-
             using (Graphics g = this.CreateGraphics())
             {
                 Rectangle r = ((ScreenControl)sender).Bounds;
                 g.DrawImage(screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
             }
-            sw.Stop();
-            sw.Reset();
         }
 
         /// <summary>

@@ -166,7 +166,7 @@ namespace BrivaLix
         {
             // Control.Invoke needs a window handle, so before the handle exists the repaint is
             // called directly.
-            if (this.Created == true)
+            if (this.Created)
             {
                 this.Invoke(new MethodInvoker(this.UpdateScreenView));
             }
@@ -178,7 +178,7 @@ namespace BrivaLix
 
         private void child_ControlPartiallyUpdated(object sender, EventArgs e)
         {
-            if (this.Created == true)
+            if (this.Created)
             {
                 // Unlike child_ControlUpdated, this redraws only the sender's area rather than
                 // invalidating the whole screen.
@@ -197,9 +197,6 @@ namespace BrivaLix
 
         private void UpdateChildView(object sender, EventArgs e)
         {
-            System.Diagnostics.Stopwatch watch = new System.Diagnostics.Stopwatch();
-            watch.Start();
-
             using (Graphics g = this.CreateGraphics())
             {
                 // The sender must be a ScreenControl; the same rectangle is copied from the back
@@ -207,9 +204,6 @@ namespace BrivaLix
                 Rectangle r = ((ScreenControl)sender).Bounds;              
                 g.DrawImage(this.screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
             }
-
-            watch.Stop();
-            watch.Reset();        
         }
         #endregion
 

@@ -1,5 +1,4 @@
 using System;
-using System.Diagnostics;
 using System.Drawing;
 using System.Windows.Forms;
 using BrivaLix.AstroPlanetsLib;
@@ -393,7 +392,7 @@ namespace BrivaLix
             try
             {
                 // Failures are logged rather than thrown so the timer keeps ticking.
-                timeText.Text = (DateTime.Now).ToString(Program.TimeFormat);
+                timeText.Text = DateTime.Now.ToString(Program.TimeFormat);
 
                 gpsCheckBox.Text2 = "GPS status: Unknown";
             }
@@ -448,18 +447,11 @@ namespace BrivaLix
         /// </summary>
         private void UpdateChildView(object sender, EventArgs e)
         {
-            Stopwatch sw1 = new Stopwatch();
-
-            sw1.Start();
-
             using (Graphics g = this.CreateGraphics())
             {
                 Rectangle r = ((ScreenControl)sender).Bounds;
                 g.DrawImage(this.screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
             }
-
-            sw1.Stop();
-            sw1.Reset();
         }
 
         protected override void RenderBackground()

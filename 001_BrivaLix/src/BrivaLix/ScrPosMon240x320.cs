@@ -340,19 +340,12 @@ namespace BrivaLix
         }
 
         void UpdateChildView(object sender, EventArgs e) {
-            System.Diagnostics.Stopwatch sw = new System.Diagnostics.Stopwatch();
-            sw.Start();
-
             // The buffer is window-sized, so the same rectangle serves as source and destination.
             // A label at (80,100,90,12) copies just that 90x12 area.
             using (Graphics g = CreateGraphics()) {
-                ScreenControl sc = ((ScreenControl)sender);
-                Rectangle r = sc.Bounds;
+                Rectangle r = ((ScreenControl)sender).Bounds;
                 g.DrawImage(screenRenderInfo.ScrBuffer, r, r, GraphicsUnit.Pixel);
             }
-
-            sw.Stop();
-            sw.Reset();
         }
 
         protected override void RenderBackground() {

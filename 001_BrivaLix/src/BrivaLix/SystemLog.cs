@@ -70,7 +70,7 @@ namespace BrivaLix
 
         private static DateTime GetDate()
         {
-            if (useUTCTime == true)
+            if (useUTCTime)
                 return DateTime.UtcNow;
             return DateTime.Now;
         }

@@ -227,8 +227,7 @@ namespace BrivaLix
             int nHandles = waitHandleArray != null ? waitHandleArray.Length : 0;
             if (waitHandleArray != null && nHandles != 0)
             {
-                int retVal = WaitForMultipleObjects(nHandles, waitHandleArray, false, (int)-1);
-                return retVal;
+                return WaitForMultipleObjects(nHandles, waitHandleArray, false, -1);
             }
             return -2;
         }
