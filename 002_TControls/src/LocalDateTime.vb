@@ -48,7 +48,6 @@ Public Class LocalDateTime
         Dim st As SYSTEM_TIME
         st = New SYSTEM_TIME()
         GetSystemTime(st)
-        Dim result As New Date(st.wYear, st.wMonth, st.wDay, st.wHour, st.wMinute, st.wSecond, st.wMilliseconds)
-        Return result
+        Return New Date(st.wYear, st.wMonth, st.wDay, st.wHour, st.wMinute, st.wSecond, st.wMilliseconds)
     End Function
 End Class

@@ -94,7 +94,6 @@ Public Class TLabel
         If Parent Is Nothing Then Exit Sub
         If dontrender = True Then Exit Sub
         Dim gr As Graphics = CType(Parent, TForm).gGx
-        Dim gbuf As Bitmap = CType(Parent, TForm).gBuf
         Dim b As Boolean = True
         If bg Is Nothing = False Then
             If bg.Image Is Nothing = False Then
@@ -142,18 +141,17 @@ Public Class TLabel
     ''' always 0. For example, TopCenter with width 100 and text width 40 gives X = 50 - 20 = 30.
     ''' </summary>
     Private Function GetLocationFromContentAlignment(ByVal alignment As ContentAlignment, ByVal sizeContent As Size) As Point
-        Dim pAligmentStart As New Point(0, 0)
-        Dim rect As New Rectangle(Left, Top, Width, Height)
+        Dim pAlignmentStart As New Point(0, 0)
         Dim margin As Byte = 2
 
         Select Case alignment
             Case ContentAlignment.TopLeft
-                pAligmentStart.X = pAligmentStart.X + margin
+                pAlignmentStart.X = pAlignmentStart.X + margin
             Case ContentAlignment.TopRight
-                pAligmentStart.X = pAligmentStart.X + (Width - sizeContent.Width - margin)
+                pAlignmentStart.X = pAlignmentStart.X + (Width - sizeContent.Width - margin)
             Case ContentAlignment.TopCenter
-                pAligmentStart.X = pAligmentStart.X + (Width / 2 - sizeContent.Width / 2)
+                pAlignmentStart.X = pAlignmentStart.X + (Width / 2 - sizeContent.Width / 2)
         End Select
-        Return pAligmentStart
+        Return pAlignmentStart
     End Function
 End Class

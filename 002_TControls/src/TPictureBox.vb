@@ -399,7 +399,6 @@ Partial Public Class TPictureBox
     ''' </summary>
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim gBuf As Bitmap = CType(Parent, TForm).gBuf
-        Dim g As Graphics = CType(Parent, TForm).gGx
         If CType(Parent, TForm).SuspendPaint = True Then Exit Sub
 
         If blitbg = False Then
