@@ -46,11 +46,10 @@ Friend Module ButtonHandler
             Case "HEADSETBUTTONHANDLER.EXE", "PRCONTROL.EXE"
                 If args.Length = 0 Then
                     ' with no args start GUI
-                    ' get real screen dimensions
-                    Dim _W, _H As Integer
+                    ' get real screen width
+                    Dim _W As Integer
                     Dim ScaleFactor As Double
                     _W = Screen.PrimaryScreen.Bounds.Width
-                    _H = Screen.PrimaryScreen.Bounds.Height
                     ' Only the form position is scaled, against a 480-pixel-wide screen. A
                     ' 240-wide screen gives 0.5, putting the form at (50, 200).
                     ScaleFactor = _W / 480
@@ -317,7 +316,6 @@ Friend Module ButtonHandler
         Dim phwnd As UInt32
         Dim ptlhp As ToolHelp.Process()
         Dim bFound As Boolean = False
-        Dim result As Integer
         Select Case BHevent
             Case PRcontrol.HeadsetButtonDouble, PRcontrol.HeadsetButtonLong, PRcontrol.RemoteControl
                 ptlhp = ToolHelp.Process.GetProcesses
@@ -363,7 +361,7 @@ Friend Module ButtonHandler
                                                 ' PRcontrol.Length is 21, so "PRESET 3" sends 24. A
                                                 ' missing number leaves Flags at -1, and a
                                                 ' non-numeric one makes CInt throw.
-                                                pb.Flags = 21 + CInt(args(1))
+                                                pb.Flags = PRcontrol.Length + CInt(args(1))
                                             End If
                                         Case "PRESETPREV"
                                             pb.Flags = PRcontrol.PresetPrev
@@ -403,7 +401,7 @@ Friend Module ButtonHandler
                             End Select
                             If pb.Flags >= 0 Then
                                 ' succeeded to identify flag
-                                result = WriteMsgQueue(m_hQueue, pb.Data, pb.Data.Length, 0, pb.Flags)
+                                WriteMsgQueue(m_hQueue, pb.Data, pb.Data.Length, 0, pb.Flags)
                             End If
                             TPlatform.CloseHandle(New IntPtr(m_hQueue))
                         End If
@@ -479,11 +477,9 @@ Friend Module ButtonHandler
     ''' starts the original Redial.
     ''' </summary>
     Private Sub dbltest_click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim btn As Button = CType(sender, Button)
         SendEvent(PRcontrol.HeadsetButtonDouble, Nothing)
     End Sub
     Private Sub lngtest_click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim btn As Button = CType(sender, Button)
         SendEvent(PRcontrol.HeadsetButtonLong, Nothing)
     End Sub
 End Module
