@@ -130,19 +130,19 @@ namespace BrivaLix
         /// </summary>
         public override void OnRender(Rectangle bounds, ScreenRenderInfo renderInfo)
         {
-        	StringFormat sLicenseTypeText = new StringFormat();
-            sLicenseTypeText.LineAlignment = StringAlignment.Near;
-            sLicenseTypeText.Alignment = StringAlignment.Near;
+        	StringFormat sSupportText = new StringFormat();
+            sSupportText.LineAlignment = StringAlignment.Near;
+            sSupportText.Alignment = StringAlignment.Near;
             // NoClip lets help text that wraps past 50 px still be drawn instead of being cut off.
-            sLicenseTypeText.FormatFlags = StringFormatFlags.NoClip;
+            sSupportText.FormatFlags = StringFormatFlags.NoClip;
 
             string text;
-            Rectangle rectLicenseTypeText = new Rectangle(bounds.X, bounds.Y, bounds.Width, 50);
+            Rectangle rectSupportText = new Rectangle(bounds.X, bounds.Y, bounds.Width, 50);
             
             text =  Program.SupportText;
             
             using (SolidBrush brush = new SolidBrush(Color.FromArgb(148, 162, 180)))
-                renderInfo.ScrGraphics.DrawString(text, this.licenseFont, brush, rectLicenseTypeText, sLicenseTypeText);
+                renderInfo.ScrGraphics.DrawString(text, this.licenseFont, brush, rectSupportText, sSupportText);
 
 
 
@@ -165,15 +165,15 @@ namespace BrivaLix
                     renderInfo.ScrGraphics.DrawString(text, this.uriFont, brush, rectUrlText, sUrlText);
             }
 
-        	StringFormat sprogramAuthorText = new StringFormat();
-            sprogramAuthorText.LineAlignment = StringAlignment.Near;
-            sprogramAuthorText.Alignment = StringAlignment.Near;
-            sprogramAuthorText.FormatFlags = StringFormatFlags.NoClip;
+        	StringFormat sSupportText2 = new StringFormat();
+            sSupportText2.LineAlignment = StringAlignment.Near;
+            sSupportText2.Alignment = StringAlignment.Near;
+            sSupportText2.FormatFlags = StringFormatFlags.NoClip;
 
-            Rectangle rectProgramAuthorText = new Rectangle(bounds.X, bounds.Y + 50 + 10 + 12 + 10, bounds.Width, 12);
+            Rectangle rectSupportText2 = new Rectangle(bounds.X, bounds.Y + 50 + 10 + 12 + 10, bounds.Width, 12);
             text = Program.SupportText2;
             using (SolidBrush brush = new SolidBrush(Color.FromArgb(148, 162, 180)))
-                renderInfo.ScrGraphics.DrawString(text, this.supportTextFont, brush, rectProgramAuthorText, sprogramAuthorText);
+                renderInfo.ScrGraphics.DrawString(text, this.supportTextFont, brush, rectSupportText2, sSupportText2);
 
 
             StringFormat sEMailText = new StringFormat();
@@ -193,9 +193,9 @@ namespace BrivaLix
                 using (SolidBrush brush = new SolidBrush(Color.FromArgb(51, 153, 204)))
                     renderInfo.ScrGraphics.DrawString(text, this.eMailFont, brush, rectEMailText, sEMailText);
             }
-            sLicenseTypeText.Dispose();
+            sSupportText.Dispose();
             sUrlText.Dispose();
-            sprogramAuthorText.Dispose();
+            sSupportText2.Dispose();
             sEMailText.Dispose();
         }
     }
